@@ -1,0 +1,91 @@
+Imports BasicEntities
+Partial Module mObtenerPuntosInterseccion
+
+    'Para calcular la intersección de rectas y arcos usamos la ecuación de las rectas   y-y0=m(x-x0)
+    'y para arcos y circulos la ecuación del circulo (x-Xc)^2+(y-Yc)^2=r^2
+
+    Public Function ObtenerPuntosInterseccion(ByRef rec1 As Recta, ByVal rec2 As Recta, ByRef Ptos() As Punto) As Boolean
+        'Funcion para calcular los puntos de intersección entre dos rectas
+
+        Dim m1, m2, n1, n2 As Double
+        Dim sc, tc As Double
+
+        Dim X1A As Double = rec1.A.X
+        Dim Y1A As Double = rec1.A.Y
+        Dim X1B As Double = rec1.B.X
+        Dim Y1B As Double = rec1.B.Y
+        Dim X2A As Double = rec2.A.X
+        Dim Y2A As Double = rec2.A.Y
+        Dim X2B As Double = rec2.B.X
+        Dim Y2B As Double = rec2.B.Y
+
+        'pendiente y valor de la recta 1
+        m1 = (Y1B - Y1A) / (X1B - X1A)
+        ' For a vertical segment the slope divides by zero and is infinite, so n1 is not
+        ' meaningful. The IsInfinity checks below handle that case.
+        n1 = Y1A - m1 * X1A
+
+        'pendiente y valor de la recta 2
+        m2 = (Y2B - Y2A) / (X2B - X2A)
+        n2 = Y2A - m2 * X2A
+
+        'hallamos valor de la interseccion
+        sc = (n2 - n1) / (m1 - m2)
+        ' sc is computed before the vertical and parallel checks. Those branches either overwrite
+        ' it or return, so a value from m1 = m2 is never used.
+        sc = Math.Round(sc, 8)
+
+
+        ' For a vertical line x is fixed at that line's X, and y is taken from the equation of the
+        ' other line.
+        If Double.IsInfinity(m1) Then 'recta 1 paralela al eje y
+            sc = X1A
+            tc = m2 * X1A + n2
+        ElseIf Double.IsInfinity(m2) Then 'recta 2 paralela al eje y
+            sc = X2A
+            tc = m1 * X2A + n1
+        Else
+            ' If the slopes are equal within IsEqual3, coincident lines report a single point, the
+            ' A end of rec1, rather than the shared stretch. Parallel lines that do not coincide
+            ' return False.
+            If Equals.IsEqual3(m1, m2) Then
+                If Equals.IsEqual3(n1, n2) Then 'las rectas coinciden
+                    ' Ptos is replaced here, not appended to, so callers pass an empty array.
+                    ReDim Ptos(0)
+                    Dim ptoaux As Punto
+                    ptoaux = New Punto
+                    ptoaux.X = Math.Round(X1A, 8)
+                    ptoaux.Y = Math.Round(Y1A, 8)
+                    Ptos(0) = ptoaux
+                    Return True
+                Else
+                    Return False
+                End If
+            End If
+            tc = m1 * sc + n1
+        End If
+
+
+        'miramos si el punto está dentro del segmento para ambos segmentos
+        If (Equals.IsLessEqual3(sc, X1A) AndAlso Equals.IsGreaterEqual3(sc, X1B)) OrElse (Equals.IsLessEqual3(sc, X1B) AndAlso Equals.IsGreaterEqual3(sc, X1A)) Then
+            If (Equals.IsLessEqual3(tc, Y1A) AndAlso Equals.IsGreaterEqual3(tc, Y1B)) OrElse (Equals.IsLessEqual3(tc, Y1B) AndAlso Equals.IsGreaterEqual3(tc, Y1A)) Then
+                If (Equals.IsLessEqual3(sc, X2A) AndAlso Equals.IsGreaterEqual3(sc, X2B)) OrElse (Equals.IsLessEqual3(sc, X2B) AndAlso Equals.IsGreaterEqual3(sc, X2A)) Then
+                    If (Equals.IsLessEqual3(tc, Y2A) AndAlso Equals.IsGreaterEqual3(tc, Y2B)) OrElse (Equals.IsLessEqual3(tc, Y2B) AndAlso Equals.IsGreaterEqual3(tc, Y2A)) Then
+
+                        ReDim Ptos(0)
+                        Dim ptoaux As Punto
+                        ptoaux = New Punto
+                        ptoaux.X = Math.Round(sc, 8)
+                        ptoaux.Y = Math.Round(tc, 8)
+                        Ptos(0) = ptoaux
+
+                        Return True
+                    End If
+                End If
+            End If
+        End If
+        Return False
+    End Function
+
+
+End Module

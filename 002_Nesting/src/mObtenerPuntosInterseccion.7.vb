@@ -1,0 +1,102 @@
+Imports BasicEntities
+Partial Module mObtenerPuntosInterseccion
+    ''' <summary>
+    ''' Intersects the circle with the segment, keeping roots inside the segment's X and Y range.
+    ''' Points are appended to ptos.
+    ''' </summary>
+    Public Function ObtenerPuntosInterseccion(ByRef cir As Circulo, ByRef rec As Recta, ByRef ptos() As Punto) As Boolean
+        Dim a As Double
+        Dim b As Double
+        Dim d, e, f As Double
+        Dim solutions As Boolean = False
+
+        Dim AxisX0, AxisY0, Ax, Ay As Double
+
+        AxisX0 = rec.A.X
+        AxisY0 = rec.A.Y
+        Ax = rec.B.X
+        Ay = rec.B.Y
+
+        a = (Ay - AxisY0) / (Ax - AxisX0)
+        b = AxisY0 - a * AxisX0
+
+
+        Dim x1, x2, y1, y2, dis As Double
+
+        Dim xc As Double = cir.Centro.X
+        Dim yc As Double = cir.Centro.Y
+
+        If Double.IsInfinity(a) Then
+            'recta paralela al eje y
+            x1 = AxisX0
+            x2 = AxisX0
+            'segun formula del circulo
+            dis = cir.Radio ^ 2 - ((x1 - xc) ^ 2)
+
+
+            ' Unlike the Recta-Circulo overload, a tangent vertical segment, where dis is near
+            ' zero, returns False here.
+            If Equals.IsLessEqual(dis, 0, mTolerance) Then
+                Return False
+            End If
+
+            y1 = Math.Sqrt(dis) + yc
+            y2 = -Math.Sqrt(dis) + yc
+        Else
+            ' Quadratic d*x^2 + e*x + f = 0 from putting the line into the circle equation.
+            d = a ^ 2 + 1
+            e = 2 * a * b - 2 * xc - 2 * yc * a
+            f = (-b * 2 * yc + b ^ 2 + xc ^ 2 + yc ^ 2 - cir.Radio ^ 2)
+
+            Dim disc As Double
+            ' Rounded to 8 decimals for the sign tests. A negative or near-zero value means
+            ' tangency or no crossing.
+            disc = Math.Round(e ^ 2 - 4 * d * f, 8)
+
+            If Equals.IsLess(disc, 0) Then
+                Return False
+            End If
+
+            If Equals.IsEqual(disc, 0, mTolerance) Then
+                Return False
+            End If
+
+            ' The root uses the unrounded discriminant.
+            dis = Math.Sqrt(e ^ 2 - 4 * d * f)
+
+            x1 = (-e + dis) / (2 * d)
+            x2 = (-e - dis) / (2 * d)
+            '1(x1,y1) y 2(x2, y2o)
+            y1 = a * x1 + b
+            y2 = a * x2 + b
+        End If
+
+        'sabemos que los puntos de corte estan en el rango del segmento
+        If Equals.IsLessEqual3(x1, AxisX0) AndAlso Equals.IsGreaterEqual3(x1, Ax) OrElse
+            Equals.IsLessEqual3(x1, Ax) AndAlso Equals.IsGreaterEqual3(x1, AxisX0) Then
+            ' A root is kept only if it falls within the segment's range. Both roots are checked
+            ' separately.
+            If Equals.IsLessEqual3(y1, AxisY0) AndAlso Equals.IsGreaterEqual3(y1, Ay) OrElse
+                 Equals.IsLessEqual3(y1, Ay) AndAlso Equals.IsGreaterEqual3(y1, AxisY0) Then
+                ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
+                ptos(ptos.GetUpperBound(0)) = New Punto
+                ptos(ptos.GetUpperBound(0)).X = x1
+                ptos(ptos.GetUpperBound(0)).Y = y1
+                solutions = True
+            End If
+        End If
+        If Equals.IsLessEqual3(x2, AxisX0) AndAlso Equals.IsGreaterEqual3(x2, Ax) OrElse
+          Equals.IsLessEqual3(x2, Ax) AndAlso Equals.IsGreaterEqual3(x2, AxisX0) Then
+            If Equals.IsLessEqual3(y2, AxisY0) AndAlso Equals.IsGreaterEqual3(y2, Ay) OrElse
+                 Equals.IsLessEqual3(y2, Ay) AndAlso Equals.IsGreaterEqual3(y2, AxisY0) Then
+                ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
+                ptos(ptos.GetUpperBound(0)) = New Punto
+                ptos(ptos.GetUpperBound(0)).X = x2
+                ptos(ptos.GetUpperBound(0)).Y = y2
+                solutions = True
+            End If
+        End If
+        Return solutions
+    End Function
+
+End Module
