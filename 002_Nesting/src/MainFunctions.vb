@@ -3,7 +3,7 @@ Option Explicit On
 Imports System
 Imports BasicEntities
 
-Module MainFunctions
+Public Module MainFunctions
 
     ' devuelve al azar 1 (45 grados) , 2 (90 grados) , 3 (180 grados)
     '                  4 (bloqueo) ,5(mejor angulo) , 2
@@ -422,13 +422,13 @@ Module MainFunctions
                     ' narrower span and then to position.
                     Dim areaNorm As Double = (areaSum + fig(i)(j).Area) / areaSheetFig
 
-                    If Equals.IsEqual3(areaNorm, maxAreaNorm) Then
+                    If IsEqual3(areaNorm, maxAreaNorm) Then
 
-                        If Equals.IsEqual3(areaSheetFig, minAreaSheet) Then
+                        If IsEqual3(areaSheetFig, minAreaSheet) Then
 
                             If orden Then
 
-                                If Equals.IsLess3(fig(i)(j).xMax, Xs) Then
+                                If IsLess3(fig(i)(j).xMax, Xs) Then
                                     Xs = fig(i)(j).xMax
                                     sizeSheet = j
                                     minAreaSheet = areaSheetFig
@@ -437,7 +437,7 @@ Module MainFunctions
 
                             Else
 
-                                If Equals.IsGreater3(fig(i)(j).yMax, Ys) Then
+                                If IsGreater3(fig(i)(j).yMax, Ys) Then
                                     Ys = fig(i)(j).yMax
                                     sizeSheet = j
                                     minAreaSheet = areaSheetFig
@@ -449,9 +449,9 @@ Module MainFunctions
 
                             ' When right edges match, the lower top edge wins. With matching
                             ' boxes, the centroid further left wins, then the lower one.
-                            If Equals.IsEqual3(fig(i)(sizeSheet).xMax, fig(i)(j).xMax) Then
+                            If IsEqual3(fig(i)(sizeSheet).xMax, fig(i)(j).xMax) Then
 
-                                If Equals.IsEqual3(fig(i)(sizeSheet).yMax, fig(i)(j).yMax) Then
+                                If IsEqual3(fig(i)(sizeSheet).yMax, fig(i)(j).yMax) Then
 
                                     Dim centro_s As Punto = fig(i)(sizeSheet).Centroide
                                     Dim Xc As Double = centro_s.X
@@ -462,15 +462,15 @@ Module MainFunctions
                                     Dim Xf As Double = centro_f.X
                                     Dim Yf As Double = centro_f.Y
 
-                                    If Equals.IsEqual3(Xf, Xc) Then
+                                    If IsEqual3(Xf, Xc) Then
 
-                                        If Equals.IsLess3(Yf, Yc) Then
+                                        If IsLess3(Yf, Yc) Then
                                             sizeSheet = j
                                             minAreaSheet = areaSheetFig
                                             maxAreaNorm = areaNorm
                                         End If
 
-                                    ElseIf Equals.IsLess3(Xf, Xc) Then
+                                    ElseIf IsLess3(Xf, Xc) Then
 
                                         sizeSheet = j
                                         minAreaSheet = areaSheetFig
@@ -478,7 +478,7 @@ Module MainFunctions
 
                                     End If
 
-                                ElseIf Equals.IsGreater3(fig(i)(sizeSheet).yMax, fig(i)(j).yMax) Then
+                                ElseIf IsGreater3(fig(i)(sizeSheet).yMax, fig(i)(j).yMax) Then
 
                                     sizeSheet = j
                                     minAreaSheet = areaSheetFig
@@ -486,7 +486,7 @@ Module MainFunctions
 
                                 End If
 
-                            ElseIf Equals.IsGreater3(fig(i)(sizeSheet).xMax, fig(i)(j).xMax) Then
+                            ElseIf IsGreater3(fig(i)(sizeSheet).xMax, fig(i)(j).xMax) Then
 
                                 sizeSheet = j
                                 minAreaSheet = areaSheetFig
@@ -494,27 +494,27 @@ Module MainFunctions
 
                             End If
 
-                        ElseIf Equals.IsLess3(areaSheetFig, minAreaSheet) Then
+                        ElseIf IsLess3(areaSheetFig, minAreaSheet) Then
                             sizeSheet = j
                             minAreaSheet = areaSheetFig
                             maxAreaNorm = areaNorm
                         End If
 
 
-                    ElseIf Equals.IsGreater3(areaNorm, maxAreaNorm) Then
+                    ElseIf IsGreater3(areaNorm, maxAreaNorm) Then
                         sizeSheet = j
                         minAreaSheet = areaSheetFig
                         maxAreaNorm = areaNorm
 
                         If orden Then
-                            If (Equals.IsLess3(fig(i)(j).xMax, Xs)) Then
+                            If (IsLess3(fig(i)(j).xMax, Xs)) Then
                                 'almacenamos la posición del eje Xs en el que se ha
                                 'parado la figura
                                 Xs = fig(i)(j).xMax
                             End If
                         Else
 
-                            If (Equals.IsGreater3(fig(i)(j).yMax, Ys)) Then
+                            If (IsGreater3(fig(i)(j).yMax, Ys)) Then
                                 'almacenamos la posición del eje Ys en el que se ha
                                 'parado la figura
                                 Ys = fig(i)(j).yMax
@@ -665,9 +665,9 @@ Module MainFunctions
                     Dim areaNorm As Double = (areaSum + fig(i)(j).Area) / areaSheetFig
 
 
-                    If (Equals.IsEqual3(areaNorm, maxAreaNorm)) Then
+                    If (IsEqual3(areaNorm, maxAreaNorm)) Then
 
-                        If (Equals.IsEqual3(areaSheetFig, minAreaSheet)) Then
+                        If (IsEqual3(areaSheetFig, minAreaSheet)) Then
 
                             Dim centro_s As Punto = fig(i)(sizeSheet).Centroide
                             Dim Xc As Double = centro_s.X
@@ -678,7 +678,7 @@ Module MainFunctions
                             Dim Yf As Double = centro_f.Y
 
                             ' Ties here prefer the centroid further right, then the lower one.
-                            If Equals.IsEqual3(Xf, Xc) Then
+                            If IsEqual3(Xf, Xc) Then
                                 If (Yf < Yc) Then
                                     sizeSheet = j
                                     minAreaSheet = areaSheetFig
@@ -1141,8 +1141,8 @@ Module MainFunctions
 
                         ' Crossings by an f1 edge whose xMin or yMin matches the shadow's left or
                         ' bottom bound are ignored.
-                        If par And Not Equals.IsEqual(f1.Exterior.Lineas(j).xMin, s.xMin) _
-                           And Not Equals.IsEqual(f1.Exterior.Lineas(j).yMin, s.yMin) Then
+                        If par And Not IsEqual(f1.Exterior.Lineas(j).xMin, s.xMin) _
+                           And Not IsEqual(f1.Exterior.Lineas(j).yMin, s.yMin) Then
 
                             itr_existe = par
 
@@ -1552,7 +1552,7 @@ Module MainFunctions
 
         Dim Recto As Linea
         Dim numSolape As List(Of Punto)
-        Dim common As Punto.Point2DEqlComparer = Punto.eqlComparer(Equals.mTolerance)
+        Dim common As Punto.Point2DEqlComparer = Punto.eqlComparer(mTolerance)
         Dim pAux() As Punto
         Dim p As Polilinea
         Dim desp_vert As Double
@@ -1573,7 +1573,7 @@ Module MainFunctions
                     'Busco la coordenada X del punto inferior de la figura f1
 
                     For i As Integer = 0 To f1.Exterior.Lineas.GetUpperBound(0) Step 1
-                        If Equals.IsEqual3(f1.Exterior.Lineas(i).yMin, f1.yMin) Then
+                        If IsEqual3(f1.Exterior.Lineas(i).yMin, f1.yMin) Then
                             ' The last edge touching f1.yMin gives the ray's x, at the lowest
                             ' point of f1.
                             CoordenadaX = f1.Exterior.Lineas(i).SacarXPuntoInferior(f1.yMin)
@@ -1595,15 +1595,15 @@ Module MainFunctions
                         'Si el numero de cortes es impar y el hueco esta cerrado, f1 cabe en el hueco
                         'cuando su caja contenedora queda dentro de la del hueco
                         If (numSolape.Count Mod 2 = 1) And
-                            Equals.IsEqual(f2.Interior(j).Lineas(0).A.X, f2.Interior(j).Lineas(f2.Interior(j).Lineas.Count - 1).B.X) And
-                            Equals.IsEqual(f2.Interior(j).Lineas(0).A.Y, f2.Interior(j).Lineas(f2.Interior(j).Lineas.Count - 1).B.Y) Then
+                            IsEqual(f2.Interior(j).Lineas(0).A.X, f2.Interior(j).Lineas(f2.Interior(j).Lineas.Count - 1).B.X) And
+                            IsEqual(f2.Interior(j).Lineas(0).A.Y, f2.Interior(j).Lineas(f2.Interior(j).Lineas.Count - 1).B.Y) Then
 
                             ' Odd crossings, a closed hole and f1's box inside the hole's box mean
                             ' f1 sits in the hole and needs no move.
-                            If Equals.IsGreaterEqual3(f1.xMin, f2.Interior(j).xMin) AndAlso
-                               Equals.IsLessEqual3(f1.xMax, f2.Interior(j).xMax) AndAlso
-                               Equals.IsGreaterEqual3(f1.yMin, f2.Interior(j).yMin) AndAlso
-                               Equals.IsLessEqual3(f1.yMax, f2.Interior(j).yMax) Then
+                            If IsGreaterEqual3(f1.xMin, f2.Interior(j).xMin) AndAlso
+                               IsLessEqual3(f1.xMax, f2.Interior(j).xMax) AndAlso
+                               IsGreaterEqual3(f1.yMin, f2.Interior(j).yMin) AndAlso
+                               IsLessEqual3(f1.yMax, f2.Interior(j).yMax) Then
 
                                 ResolveContainedShapes = False
                                 Exit Function
@@ -1646,7 +1646,7 @@ Module MainFunctions
 
                         For z As Integer = 0 To p_exteriores.Count - 1 Step 1
 
-                            If Equals.IsEqual3(desp_vert, 0) OrElse desp_vert > p_exteriores(z).Y - f1.yMin Then
+                            If IsEqual3(desp_vert, 0) OrElse desp_vert > p_exteriores(z).Y - f1.yMin Then
 
                                 If Math.Round(p_exteriores(z).Y - f1.yMin, 8) > 0 Then
                                     desp_vert = p_exteriores(z).Y - f1.yMin
@@ -1658,7 +1658,7 @@ Module MainFunctions
 
                         For z As Integer = 0 To p_interiores.Count - 1 Step 1
 
-                            If Equals.IsEqual3(desp_vert, 0) OrElse desp_vert > p_interiores(z).Y - f1.yMin Then
+                            If IsEqual3(desp_vert, 0) OrElse desp_vert > p_interiores(z).Y - f1.yMin Then
 
                                 If Math.Round(p_interiores(z).Y - f1.yMin, 8) > 0 Then
                                     desp_vert = p_interiores(z).Y - f1.yMin
@@ -1697,11 +1697,11 @@ Module MainFunctions
         Dim eql As Punto.Point2DEqlComparer
 
         'Si la polilinea esta cerrada los puntos de corte se comparan con una tolerancia de 0.001
-        If Equals.IsEqual(lineas(0).A.X, lineas(lineas.GetUpperBound(0)).B.X) And Equals.IsEqual(lineas(0).A.Y, lineas(lineas.GetUpperBound(0)).B.Y) Then
+        If IsEqual(lineas(0).A.X, lineas(lineas.GetUpperBound(0)).B.X) And IsEqual(lineas(0).A.Y, lineas(lineas.GetUpperBound(0)).B.Y) Then
             ' On a closed outline, crossings closer than 0.001 count as one.
             eql = Punto.eqlComparer(0.001)
         Else
-            eql = Punto.eqlComparer(Equals.mTolerance2)
+            eql = Punto.eqlComparer(mTolerance2)
         End If
 
         Dim p As New List(Of Punto)
@@ -1714,7 +1714,7 @@ Module MainFunctions
             p2 = {}
             ' Vertical straight edges run along the ray and give no single crossing, so they are
             ' skipped.
-            If Not TypeOf lineas(x) Is Recta OrElse Not Equals.IsEqual3(lineas(x).A.X, lineas(x).B.X) Then
+            If Not TypeOf lineas(x) Is Recta OrElse Not IsEqual3(lineas(x).A.X, lineas(x).B.X) Then
                 mObtenerPuntosInterseccion.ObtenerPuntosInterseccion(r, lineas(x), p2)
 
                 Dim pt1 As Punto = New Punto()
@@ -1739,7 +1739,7 @@ Module MainFunctions
 
                     'Se descartan los cortes en el extremo izquierdo de la primitiva
                     'y los puntos repetidos
-                    If TypeOf lineas(x) Is Circulo OrElse Not p2(i).EqualTo(pt1, Equals.ToleranceSmall) Then
+                    If TypeOf lineas(x) Is Circulo OrElse Not p2(i).EqualTo(pt1, ToleranceSmall) Then
                         If Not p.Contains(p2(i), eql) Then
                             p.Add(p2(i))
                         End If
@@ -1800,10 +1800,10 @@ Module MainFunctions
             ' With bMultiTorch only diagonal separation gives False: one box wholly above and
             ' right of the other, or wholly below and left. Boxes apart on one axis only, or
             ' placed above-left, still give True.
-            If (Equals.IsGreaterEqual3(f2.yMin, f1.yMax) And Equals.IsGreaterEqual3(f2.xMin, f1.xMax)) _
-                        Or (Equals.IsLessEqual3(f2.yMax, f1.yMin) And Equals.IsLessEqual3(f2.xMax, f1.xMin)) _
-                  Or (Equals.IsGreaterEqual3(f1.yMin, f2.yMax) And Equals.IsGreaterEqual3(f1.xMin, f2.xMax)) _
-                        Or (Equals.IsLessEqual3(f1.yMax, f2.yMin) And Equals.IsLessEqual3(f1.xMax, f2.xMin)) Then
+            If (IsGreaterEqual3(f2.yMin, f1.yMax) And IsGreaterEqual3(f2.xMin, f1.xMax)) _
+                        Or (IsLessEqual3(f2.yMax, f1.yMin) And IsLessEqual3(f2.xMax, f1.xMin)) _
+                  Or (IsGreaterEqual3(f1.yMin, f2.yMax) And IsGreaterEqual3(f1.xMin, f2.xMax)) _
+                        Or (IsLessEqual3(f1.yMax, f2.yMin) And IsLessEqual3(f1.xMax, f2.xMin)) Then
 
                 EstaDentro = False
             Else
@@ -1812,10 +1812,10 @@ Module MainFunctions
             'En otro caso nos aseguramos que la figura este dentro del exterior de la otra
         Else
 
-            If (Equals.IsGreaterEqual3(f1.xMin, f2.xMin)) _
-            AndAlso (Equals.IsLessEqual3(f1.xMax, f2.xMax)) _
-            AndAlso Equals.IsGreaterEqual3(f1.yMin, f2.yMin) _
-            AndAlso (Equals.IsLessEqual3(f1.yMax, f2.yMax)) Then
+            If (IsGreaterEqual3(f1.xMin, f2.xMin)) _
+            AndAlso (IsLessEqual3(f1.xMax, f2.xMax)) _
+            AndAlso IsGreaterEqual3(f1.yMin, f2.yMin) _
+            AndAlso (IsLessEqual3(f1.yMax, f2.yMax)) Then
 
                 EstaDentro = True
             Else
@@ -2053,29 +2053,29 @@ Module MainFunctions
 
         beta = Math.Abs(alfa)
 
-        If (Equals.IsLessEqual3(beta, Math.PI / 2)) Then
+        If (IsLessEqual3(beta, Math.PI / 2)) Then
 
-            If (Equals.IsLessEqual3(x, 0) AndAlso Equals.IsGreaterEqual3(y, 0)) Then
+            If (IsLessEqual3(x, 0) AndAlso IsGreaterEqual3(y, 0)) Then
                 'Segundo cuadrante
                 Cuadrantes = Math.PI - beta
-            ElseIf (Equals.IsLessEqual3(x, 0) AndAlso Equals.IsLessEqual3(y, 0)) Then
+            ElseIf (IsLessEqual3(x, 0) AndAlso IsLessEqual3(y, 0)) Then
                 'Tercer cuadrante
                 Cuadrantes = Math.PI + beta
-            ElseIf (Equals.IsGreaterEqual3(x, 0) AndAlso Equals.IsLessEqual3(y, 0)) Then
+            ElseIf (IsGreaterEqual3(x, 0) AndAlso IsLessEqual3(y, 0)) Then
                 'Cuarto cuadrante
                 Cuadrantes = (2 * Math.PI) - beta
             Else
                 Cuadrantes = beta
             End If
 
-        ElseIf (beta > Math.PI / 2) AndAlso (Equals.IsLessEqual3(beta, Math.PI)) Then
-            If (Equals.IsGreaterEqual3(x, 0) AndAlso Equals.IsGreaterEqual3(y, 0)) Then
+        ElseIf (beta > Math.PI / 2) AndAlso (IsLessEqual3(beta, Math.PI)) Then
+            If (IsGreaterEqual3(x, 0) AndAlso IsGreaterEqual3(y, 0)) Then
                 'Primer cuadrante
                 Cuadrantes = (Math.PI / 2) - beta
-            ElseIf (Equals.IsLessEqual3(x, 0) AndAlso Equals.IsLessEqual3(y, 0)) Then
+            ElseIf (IsLessEqual3(x, 0) AndAlso IsLessEqual3(y, 0)) Then
                 'Tercer cuadrante
                 Cuadrantes = (2 * Math.PI) - beta
-            ElseIf (Equals.IsGreaterEqual3(x, 0) AndAlso Equals.IsLessEqual3(y, 0)) Then
+            ElseIf (IsGreaterEqual3(x, 0) AndAlso IsLessEqual3(y, 0)) Then
                 'Cuarto Cuadrante
                 Cuadrantes = Math.PI + beta
             Else

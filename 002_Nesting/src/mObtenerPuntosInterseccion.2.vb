@@ -48,8 +48,8 @@ Partial Module mObtenerPuntosInterseccion
             ' If the slopes are equal within IsEqual3, coincident lines report a single point, the
             ' A end of rec1, rather than the shared stretch. Parallel lines that do not coincide
             ' return False.
-            If Equals.IsEqual3(m1, m2) Then
-                If Equals.IsEqual3(n1, n2) Then 'las rectas coinciden
+            If IsEqual3(m1, m2) Then
+                If IsEqual3(n1, n2) Then 'las rectas coinciden
                     ' Ptos is replaced here, not appended to, so callers pass an empty array.
                     ReDim Ptos(0)
                     Dim ptoaux As Punto
@@ -67,10 +67,10 @@ Partial Module mObtenerPuntosInterseccion
 
 
         'miramos si el punto está dentro del segmento para ambos segmentos
-        If (Equals.IsLessEqual3(sc, X1A) AndAlso Equals.IsGreaterEqual3(sc, X1B)) OrElse (Equals.IsLessEqual3(sc, X1B) AndAlso Equals.IsGreaterEqual3(sc, X1A)) Then
-            If (Equals.IsLessEqual3(tc, Y1A) AndAlso Equals.IsGreaterEqual3(tc, Y1B)) OrElse (Equals.IsLessEqual3(tc, Y1B) AndAlso Equals.IsGreaterEqual3(tc, Y1A)) Then
-                If (Equals.IsLessEqual3(sc, X2A) AndAlso Equals.IsGreaterEqual3(sc, X2B)) OrElse (Equals.IsLessEqual3(sc, X2B) AndAlso Equals.IsGreaterEqual3(sc, X2A)) Then
-                    If (Equals.IsLessEqual3(tc, Y2A) AndAlso Equals.IsGreaterEqual3(tc, Y2B)) OrElse (Equals.IsLessEqual3(tc, Y2B) AndAlso Equals.IsGreaterEqual3(tc, Y2A)) Then
+        If (IsLessEqual3(sc, X1A) AndAlso IsGreaterEqual3(sc, X1B)) OrElse (IsLessEqual3(sc, X1B) AndAlso IsGreaterEqual3(sc, X1A)) Then
+            If (IsLessEqual3(tc, Y1A) AndAlso IsGreaterEqual3(tc, Y1B)) OrElse (IsLessEqual3(tc, Y1B) AndAlso IsGreaterEqual3(tc, Y1A)) Then
+                If (IsLessEqual3(sc, X2A) AndAlso IsGreaterEqual3(sc, X2B)) OrElse (IsLessEqual3(sc, X2B) AndAlso IsGreaterEqual3(sc, X2A)) Then
+                    If (IsLessEqual3(tc, Y2A) AndAlso IsGreaterEqual3(tc, Y2B)) OrElse (IsLessEqual3(tc, Y2B) AndAlso IsGreaterEqual3(tc, Y2A)) Then
 
                         ReDim Ptos(0)
                         Dim ptoaux As Punto

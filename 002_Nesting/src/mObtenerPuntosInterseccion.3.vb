@@ -33,7 +33,7 @@ Partial Module mObtenerPuntosInterseccion
             dis = r ^ 2 - ((x1 - xc) ^ 2)
             ' Zero or negative within mTolerance3 means the line is tangent or misses the circle.
             ' Tangency is not counted as a crossing.
-            If Equals.IsLessEqual(dis, 0, mTolerance3) Then
+            If IsLessEqual(dis, 0, mTolerance3) Then
                 Return False
             End If
             y1 = Math.Sqrt(dis) + yc
@@ -51,11 +51,11 @@ Partial Module mObtenerPuntosInterseccion
             ' near-zero value returns False with ptos unchanged.
             disc2 = Math.Round(e ^ 2 - 4 * d * f, 8)
 
-            If Equals.IsLess(disc2, 0, mTolerance) Then
+            If IsLess(disc2, 0, mTolerance) Then
                 Return False
             End If
 
-            If Equals.IsEqual(disc2, 0, mTolerance) Then
+            If IsEqual(disc2, 0, mTolerance) Then
                 Return False
             End If
 
@@ -71,10 +71,10 @@ Partial Module mObtenerPuntosInterseccion
         Dim angulo As Double
 
         'sabemos que los puntos de corte estan en el rango del segmento
-        If Equals.IsLessEqual3(x1, x1A) AndAlso Equals.IsGreaterEqual3(x1, x1B) OrElse
-            Equals.IsLessEqual3(x1, x1B) AndAlso Equals.IsGreaterEqual3(x1, x1A) Then
-            If Equals.IsLessEqual3(y1, y1A) AndAlso Equals.IsGreaterEqual3(y1, y1B) OrElse
-                 Equals.IsLessEqual3(y1, y1B) AndAlso Equals.IsGreaterEqual3(y1, y1A) Then
+        If IsLessEqual3(x1, x1A) AndAlso IsGreaterEqual3(x1, x1B) OrElse
+            IsLessEqual3(x1, x1B) AndAlso IsGreaterEqual3(x1, x1A) Then
+            If IsLessEqual3(y1, y1A) AndAlso IsGreaterEqual3(y1, y1B) OrElse
+                 IsLessEqual3(y1, y1B) AndAlso IsGreaterEqual3(y1, y1A) Then
 
                 'Comprobamos que el punto calculado esta dentro del arco
                 angulo = Math.Acos((x1 - xc) / r)
@@ -83,15 +83,15 @@ Partial Module mObtenerPuntosInterseccion
                 ' Otherwise it wraps past zero, and a point is accepted unless it lies strictly
                 ' between AnguloFin and AnguloInicio.
                 If arc.AnguloInicio < arc.AnguloFin Then
-                    If Equals.IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
-                            Equals.IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
+                    If IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
+                            IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
                         ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                         ptos(ptos.GetUpperBound(0)) = New Punto
                         ptos(ptos.GetUpperBound(0)).X = x1
                         ptos(ptos.GetUpperBound(0)).Y = y1
                         solutions = True
                     End If
-                ElseIf Not (Equals.IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
+                ElseIf Not (IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
                     ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                     ptos(ptos.GetUpperBound(0)) = New Punto
                     ptos(ptos.GetUpperBound(0)).X = x1
@@ -102,25 +102,25 @@ Partial Module mObtenerPuntosInterseccion
         End If
         ' The second root gets the same tests on its own, so zero, one or two points may be
         ' appended.
-        If Equals.IsLessEqual3(x2, x1A) AndAlso Equals.IsGreaterEqual3(x2, x1B) OrElse
-          Equals.IsLessEqual3(x2, x1B) AndAlso Equals.IsGreaterEqual3(x2, x1A) Then
-            If Equals.IsLessEqual3(y2, y1A) AndAlso Equals.IsGreaterEqual3(y2, y1B) OrElse
-                 Equals.IsLessEqual3(y2, y1B) AndAlso Equals.IsGreaterEqual3(y2, y1A) Then
+        If IsLessEqual3(x2, x1A) AndAlso IsGreaterEqual3(x2, x1B) OrElse
+          IsLessEqual3(x2, x1B) AndAlso IsGreaterEqual3(x2, x1A) Then
+            If IsLessEqual3(y2, y1A) AndAlso IsGreaterEqual3(y2, y1B) OrElse
+                 IsLessEqual3(y2, y1B) AndAlso IsGreaterEqual3(y2, y1A) Then
 
                 'Comprobamos que el punto calculado esta dentro del arco
                 angulo = Math.Acos((x2 - xc) / r)
                 angulo = Cuadrantes(angulo, x2 - xc, y2 - yc)
 
                 If arc.AnguloInicio < arc.AnguloFin Then
-                    If Equals.IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
-                            Equals.IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
+                    If IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
+                            IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
                         ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                         ptos(ptos.GetUpperBound(0)) = New Punto
                         ptos(ptos.GetUpperBound(0)).X = x2
                         ptos(ptos.GetUpperBound(0)).Y = y2
                         solutions = True
                     End If
-                ElseIf Not (Equals.IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
+                ElseIf Not (IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
                     ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                     ptos(ptos.GetUpperBound(0)) = New Punto
                     ptos(ptos.GetUpperBound(0)).X = x2

@@ -43,7 +43,7 @@ Partial Module mObtenerPuntosInterseccion
             dis = arc.Radio ^ 2 - ((x1 - xc) ^ 2)
             ' The tangent test here uses mTolerance, where the Recta-Arco overload uses
             ' mTolerance3 for the same case.
-            If Equals.IsLessEqual(dis, 0, mTolerance) Then
+            If IsLessEqual(dis, 0, mTolerance) Then
                 Return False
             End If
             y1 = Math.Sqrt(dis) + yc
@@ -61,11 +61,11 @@ Partial Module mObtenerPuntosInterseccion
             ' reported as a crossing.
             disc = Math.Round(e * e - 4 * d * f, 8)
 
-            If Equals.IsLess(disc, 0, mTolerance) Then
+            If IsLess(disc, 0, mTolerance) Then
                 Return False
             End If
 
-            If Equals.IsEqual(disc, 0, mTolerance) Then
+            If IsEqual(disc, 0, mTolerance) Then
                 Return False
             End If
 
@@ -81,10 +81,10 @@ Partial Module mObtenerPuntosInterseccion
         Dim angulo As Double
 
         'sabemos que los puntos de corte estan en el rango del segmento
-        If Equals.IsLessEqual3(x1, AxisA0) AndAlso Equals.IsGreaterEqual3(x1, Ax) OrElse
-            Equals.IsLessEqual3(x1, Ax) AndAlso Equals.IsGreaterEqual3(x1, AxisA0) Then
-            If Equals.IsLessEqual3(y1, AxisB0) AndAlso Equals.IsGreaterEqual3(y1, Ay) OrElse
-                 Equals.IsLessEqual3(y1, Ay) AndAlso Equals.IsGreaterEqual3(y1, AxisB0) Then
+        If IsLessEqual3(x1, AxisA0) AndAlso IsGreaterEqual3(x1, Ax) OrElse
+            IsLessEqual3(x1, Ax) AndAlso IsGreaterEqual3(x1, AxisA0) Then
+            If IsLessEqual3(y1, AxisB0) AndAlso IsGreaterEqual3(y1, Ay) OrElse
+                 IsLessEqual3(y1, Ay) AndAlso IsGreaterEqual3(y1, AxisB0) Then
 
                 'Comprobamos que el punto calculado esta dentro del arco
                 angulo = Math.Acos((x1 - xc) / arc.Radio)
@@ -93,15 +93,15 @@ Partial Module mObtenerPuntosInterseccion
                 ' A non-wrapping arc needs the angle inside [AnguloInicio, AnguloFin]. A wrapping
                 ' arc rejects only angles strictly between AnguloFin and AnguloInicio.
                 If arc.AnguloInicio < arc.AnguloFin Then
-                    If Equals.IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
-                            Equals.IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
+                    If IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
+                            IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
                         ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                         ptos(ptos.GetUpperBound(0)) = New Punto
                         ptos(ptos.GetUpperBound(0)).X = x1
                         ptos(ptos.GetUpperBound(0)).Y = y1
                         solutions = True
                     End If
-                ElseIf Not (Equals.IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
+                ElseIf Not (IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
                     ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                     ptos(ptos.GetUpperBound(0)) = New Punto
                     ptos(ptos.GetUpperBound(0)).X = x1
@@ -111,10 +111,10 @@ Partial Module mObtenerPuntosInterseccion
             End If
         End If
         ' The second root is checked and appended independently of the first.
-        If Equals.IsLessEqual3(x2, AxisA0) AndAlso Equals.IsGreaterEqual3(x2, Ax) OrElse
-          Equals.IsLessEqual3(x2, Ax) AndAlso Equals.IsGreaterEqual3(x2, AxisA0) Then
-            If Equals.IsLessEqual3(y2, AxisB0) AndAlso Equals.IsGreaterEqual3(y2, Ay) OrElse
-                 Equals.IsLessEqual3(y2, Ay) AndAlso Equals.IsGreaterEqual3(y2, AxisB0) Then
+        If IsLessEqual3(x2, AxisA0) AndAlso IsGreaterEqual3(x2, Ax) OrElse
+          IsLessEqual3(x2, Ax) AndAlso IsGreaterEqual3(x2, AxisA0) Then
+            If IsLessEqual3(y2, AxisB0) AndAlso IsGreaterEqual3(y2, Ay) OrElse
+                 IsLessEqual3(y2, Ay) AndAlso IsGreaterEqual3(y2, AxisB0) Then
 
                 'Comprobamos que el punto calculado esta dentro del arco
                 angulo = Math.Acos((x2 - xc) / arc.Radio)
@@ -122,15 +122,15 @@ Partial Module mObtenerPuntosInterseccion
 
 
                 If arc.AnguloInicio < arc.AnguloFin Then
-                    If Equals.IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
-                            Equals.IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
+                    If IsLessEqual(angulo, arc.AnguloFin, ToleranceSmall) AndAlso
+                            IsGreaterEqual(angulo, arc.AnguloInicio, ToleranceSmall) Then
                         ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                         ptos(ptos.GetUpperBound(0)) = New Punto
                         ptos(ptos.GetUpperBound(0)).X = x2
                         ptos(ptos.GetUpperBound(0)).Y = y2
                         solutions = True
                     End If
-                ElseIf Not (Equals.IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
+                ElseIf Not (IsLess(angulo, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(angulo, arc.AnguloFin, ToleranceSmall)) Then
                     ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                     ptos(ptos.GetUpperBound(0)) = New Punto
                     ptos(ptos.GetUpperBound(0)).X = x2

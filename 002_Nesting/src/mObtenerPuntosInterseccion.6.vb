@@ -80,7 +80,7 @@ Partial Module mObtenerPuntosInterseccion
 
             ' A discriminant at or below zero within mTolerance means the circles are tangent or
             ' do not cross, and the function returns False.
-            If Equals.IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
+            If IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
                 Return False
             End If
 
@@ -99,8 +99,8 @@ Partial Module mObtenerPuntosInterseccion
         AngAux1 = Cuadrantes(AngAux1, h_x - xc1, h_y - yc1)
 
         If arc1.AnguloInicio < arc1.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc1.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc1.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
         ElseIf Not (AngAux1 < arc1.AnguloInicio AndAlso AngAux1 > arc1.AnguloFin) Then
@@ -111,11 +111,11 @@ Partial Module mObtenerPuntosInterseccion
         AngAux1 = Cuadrantes(AngAux1, h_x - xc2, h_y - yc2)
 
         If arc2.AnguloInicio < arc2.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc2.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc2.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc2.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc2.AnguloInicio, ToleranceSmall) Then
                 match_v_x_trans = True
             End If
-        ElseIf Not (Equals.IsLess(AngAux1, arc2.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(AngAux1, arc2.AnguloFin, ToleranceSmall)) Then
+        ElseIf Not (IsLess(AngAux1, arc2.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc2.AnguloFin, ToleranceSmall)) Then
             match_v_x_trans = True
         End If
         ' A point is appended only if it lies on both arcs.
@@ -142,22 +142,22 @@ Partial Module mObtenerPuntosInterseccion
 
 
         If arc1.AnguloInicio < arc1.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc1.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc1.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
-        ElseIf Not (Equals.IsLess(AngAux1, arc1.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(AngAux1, arc1.AnguloFin, ToleranceSmall)) Then
+        ElseIf Not (IsLess(AngAux1, arc1.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc1.AnguloFin, ToleranceSmall)) Then
             match_h_x_trans = True
         End If
         AngAux1 = Math.Acos((v_x - xc2) / arc2.Radio)
         AngAux1 = Cuadrantes(AngAux1, v_x - xc2, v_y - yc2)
 
         If arc2.AnguloInicio < arc2.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc2.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc2.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc2.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc2.AnguloInicio, ToleranceSmall) Then
                 match_v_x_trans = True
             End If
-        ElseIf Not (Equals.IsLess(AngAux1, arc2.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(AngAux1, arc2.AnguloFin, ToleranceSmall)) Then
+        ElseIf Not (IsLess(AngAux1, arc2.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc2.AnguloFin, ToleranceSmall)) Then
             match_v_x_trans = True
         End If
         If match_h_x_trans Then
@@ -242,7 +242,7 @@ Partial Module mObtenerPuntosInterseccion
             c = (-x_trans * 2 * yc2) + (x_trans ^ 2) + (xc2 ^ 2) + (yc2 ^ 2) - (arc.Radio ^ 2)
 
             ' A discriminant at or below zero within mTolerance means tangency or no crossing.
-            If Equals.IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
+            If IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
                 Return False
             End If
 
@@ -261,11 +261,11 @@ Partial Module mObtenerPuntosInterseccion
         AngAux1 = Cuadrantes(AngAux1, h_x - xc2, h_y - yc2)
 
         If arc.AnguloInicio < arc.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
-        ElseIf Not (Equals.IsLess(AngAux1, arc.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(AngAux1, arc.AnguloFin, ToleranceSmall)) Then
+        ElseIf Not (IsLess(AngAux1, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc.AnguloFin, ToleranceSmall)) Then
             match_h_x_trans = True
         End If
 
@@ -292,11 +292,11 @@ Partial Module mObtenerPuntosInterseccion
         AngAux1 = Cuadrantes(AngAux1, v_x - xc2, v_y - yc2)
 
         If arc.AnguloInicio < arc.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
-        ElseIf Not (Equals.IsLess(AngAux1, arc.AnguloInicio, ToleranceSmall) AndAlso Equals.IsGreater(AngAux1, arc.AnguloFin, ToleranceSmall)) Then
+        ElseIf Not (IsLess(AngAux1, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc.AnguloFin, ToleranceSmall)) Then
             match_h_x_trans = True
         End If
 

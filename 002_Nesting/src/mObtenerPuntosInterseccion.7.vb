@@ -36,7 +36,7 @@ Partial Module mObtenerPuntosInterseccion
 
             ' Unlike the Recta-Circulo overload, a tangent vertical segment, where dis is near
             ' zero, returns False here.
-            If Equals.IsLessEqual(dis, 0, mTolerance) Then
+            If IsLessEqual(dis, 0, mTolerance) Then
                 Return False
             End If
 
@@ -53,11 +53,11 @@ Partial Module mObtenerPuntosInterseccion
             ' tangency or no crossing.
             disc = Math.Round(e ^ 2 - 4 * d * f, 8)
 
-            If Equals.IsLess(disc, 0) Then
+            If IsLess(disc, 0) Then
                 Return False
             End If
 
-            If Equals.IsEqual(disc, 0, mTolerance) Then
+            If IsEqual(disc, 0, mTolerance) Then
                 Return False
             End If
 
@@ -72,12 +72,12 @@ Partial Module mObtenerPuntosInterseccion
         End If
 
         'sabemos que los puntos de corte estan en el rango del segmento
-        If Equals.IsLessEqual3(x1, AxisX0) AndAlso Equals.IsGreaterEqual3(x1, Ax) OrElse
-            Equals.IsLessEqual3(x1, Ax) AndAlso Equals.IsGreaterEqual3(x1, AxisX0) Then
+        If IsLessEqual3(x1, AxisX0) AndAlso IsGreaterEqual3(x1, Ax) OrElse
+            IsLessEqual3(x1, Ax) AndAlso IsGreaterEqual3(x1, AxisX0) Then
             ' A root is kept only if it falls within the segment's range. Both roots are checked
             ' separately.
-            If Equals.IsLessEqual3(y1, AxisY0) AndAlso Equals.IsGreaterEqual3(y1, Ay) OrElse
-                 Equals.IsLessEqual3(y1, Ay) AndAlso Equals.IsGreaterEqual3(y1, AxisY0) Then
+            If IsLessEqual3(y1, AxisY0) AndAlso IsGreaterEqual3(y1, Ay) OrElse
+                 IsLessEqual3(y1, Ay) AndAlso IsGreaterEqual3(y1, AxisY0) Then
                 ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                 ptos(ptos.GetUpperBound(0)) = New Punto
                 ptos(ptos.GetUpperBound(0)).X = x1
@@ -85,10 +85,10 @@ Partial Module mObtenerPuntosInterseccion
                 solutions = True
             End If
         End If
-        If Equals.IsLessEqual3(x2, AxisX0) AndAlso Equals.IsGreaterEqual3(x2, Ax) OrElse
-          Equals.IsLessEqual3(x2, Ax) AndAlso Equals.IsGreaterEqual3(x2, AxisX0) Then
-            If Equals.IsLessEqual3(y2, AxisY0) AndAlso Equals.IsGreaterEqual3(y2, Ay) OrElse
-                 Equals.IsLessEqual3(y2, Ay) AndAlso Equals.IsGreaterEqual3(y2, AxisY0) Then
+        If IsLessEqual3(x2, AxisX0) AndAlso IsGreaterEqual3(x2, Ax) OrElse
+          IsLessEqual3(x2, Ax) AndAlso IsGreaterEqual3(x2, AxisX0) Then
+            If IsLessEqual3(y2, AxisY0) AndAlso IsGreaterEqual3(y2, Ay) OrElse
+                 IsLessEqual3(y2, Ay) AndAlso IsGreaterEqual3(y2, AxisY0) Then
                 ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                 ptos(ptos.GetUpperBound(0)) = New Punto
                 ptos(ptos.GetUpperBound(0)).X = x2

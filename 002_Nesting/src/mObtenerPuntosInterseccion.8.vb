@@ -73,7 +73,7 @@ Partial Module mObtenerPuntosInterseccion
             c = (-x_trans * 2 * yc1) + (x_trans ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (cir.Radio ^ 2)
 
             ' Tangency or no crossing returns False before any point is appended.
-            If Equals.IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
+            If IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
                 Return False
             End If
 
@@ -95,8 +95,8 @@ Partial Module mObtenerPuntosInterseccion
         ' A non-wrapping arc needs [AnguloInicio, AnguloFin]. For a wrapping arc the test compares
         ' values rounded to 8 decimals instead of using ToleranceSmall.
         If arc.AnguloInicio < arc.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
         ElseIf Not (Math.Round(AngAux1, 8) < Math.Round(arc.AnguloInicio, 8) AndAlso
@@ -121,8 +121,8 @@ Partial Module mObtenerPuntosInterseccion
         AngAux1 = Cuadrantes(AngAux1, v_x - xc2, v_y - yc2)
 
         If arc.AnguloInicio < arc.AnguloFin Then
-            If Equals.IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
-                    Equals.IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
+            If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
+                    IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
         ElseIf Not (Math.Round(AngAux1, 8) < Math.Round(arc.AnguloInicio, 8) AndAlso

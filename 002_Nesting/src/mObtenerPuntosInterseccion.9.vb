@@ -68,7 +68,7 @@ Partial Module mObtenerPuntosInterseccion
 
             ' A discriminant at or below zero within mTolerance means tangency or no crossing, so
             ' nothing is appended.
-            If Equals.IsLessEqual(b ^ 2 - (4 * a * c), 0, mTolerance) Then
+            If IsLessEqual(b ^ 2 - (4 * a * c), 0, mTolerance) Then
                 Return False
             End If
 

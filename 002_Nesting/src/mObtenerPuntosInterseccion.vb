@@ -1,6 +1,6 @@
 Imports BasicEntities
 
-Partial Module mObtenerPuntosInterseccion
+Public Partial Module mObtenerPuntosInterseccion
 
     ''' <summary>
     ''' Intersects the outer boundary and then each hole of fig1 with the whole of fig2, appending

@@ -1,7 +1,7 @@
 Imports BasicEntities
 Imports System.Linq
 
-Module mResolveIntersect
+Public Module mResolveIntersect
     ''' <summary>
     ''' Picks the overload for the runtime pair of shape types. Every overload measures how far the
     ''' second shape lies above the first over the X range both share, so a positive result is

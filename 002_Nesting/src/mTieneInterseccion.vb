@@ -1,6 +1,6 @@
 Imports BasicEntities
 
-Module mTieneInterseccion
+Public Module mTieneInterseccion
 
     ''' <summary>
     ''' Picks the overload from the runtime types. Checks run in order Recta, Arco, Circulo, so an
