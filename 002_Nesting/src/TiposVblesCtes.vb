@@ -21,7 +21,9 @@ Public Module TiposVblesCtes
     Public currentBW As BackgroundWorker
     Public INIpath As String
 
-    Private Declare Function WritePrivateProfileString Lib "kernel32" (ByVal section As String, ByVal key As String, ByVal val As String, ByVal filePath As String) As Long
+    <Runtime.InteropServices.DllImport("kernel32", EntryPoint:="WritePrivateProfileString")>
+    Private Function WritePrivateProfileString(ByVal section As String, ByVal key As String, ByVal val As String, ByVal filePath As String) As Long
+    End Function
 
     ''' <summary>Writes Key = Value under Section of INIpath, commas in Value becoming dots.</summary>
     Public Sub EscribirIni(ByVal Section As String, ByVal Key As String, ByVal Value As String)
