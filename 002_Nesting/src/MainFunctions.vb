@@ -728,9 +728,7 @@ Public Module MainFunctions
     Public Function BottomLeftFill(ByRef fig()() As Figura, ByVal chapa As Chapa, ByRef sol() As Figura,
                                    ByVal bMultiTorch As Boolean) As Double
 
-        ' Works on the module level Shapes, not on fig, and the score is not kept, so this returns
-        ' 0; only sol carries the result.
-        BottomLeftFillCol(Shapes, chapa, sol, bMultiTorch)
+        BottomLeftFill = BottomLeftFillCol(fig, chapa, sol, bMultiTorch)
         Exit Function
 
     End Function
