@@ -32,9 +32,7 @@ Public Partial Module mObtenerPuntosInterseccion
 
         For i As Integer = 0 To fig1.Interior.GetUpperBound(0)
             ReDim PuntosAux(-1)
-            ' With OrElse the call only runs while inter is still False. Once a crossing is found,
-            ' later holes are not examined and add no points.
-            inter = inter OrElse ObtenerPuntosInterseccion(fig1.Interior(i), fig2, PuntosAux)
+            inter = ObtenerPuntosInterseccion(fig1.Interior(i), fig2, PuntosAux) OrElse inter
 
             tam = ptos.GetUpperBound(0)
             ReDim Preserve ptos(tam + PuntosAux.Length)
@@ -67,7 +65,7 @@ Public Partial Module mObtenerPuntosInterseccion
 
         For i As Integer = 0 To fig.Interior.GetUpperBound(0)
             ReDim PuntosAux(-1)
-            inter = inter OrElse ObtenerPuntosInterseccion(pol1, fig.Interior(i), PuntosAux)
+            inter = ObtenerPuntosInterseccion(pol1, fig.Interior(i), PuntosAux) OrElse inter
 
             tam = ptos.GetUpperBound(0)
             ReDim Preserve ptos(tam + PuntosAux.Length)
@@ -78,8 +76,7 @@ Public Partial Module mObtenerPuntosInterseccion
     End Function
 
     ''' <summary>
-    ''' Tests every segment of pol1 against every segment of pol2. Because of OrElse, pairs after
-    ''' the first crossing are not examined.
+    ''' Tests every segment of pol1 against every segment of pol2.
     ''' </summary>
     Public Function ObtenerPuntosInterseccion(ByRef pol1 As Polilinea, ByRef pol2 As Polilinea, ByRef ptos() As Punto) As Boolean
         Dim PuntosAux() As Punto
@@ -90,7 +87,7 @@ Public Partial Module mObtenerPuntosInterseccion
                 ' Reset for each pair so that only that pair's points are appended. The
                 ' Recta-Recta overload replaces its array instead of appending to it.
                 ReDim PuntosAux(-1)
-                inter = inter OrElse ObtenerPuntosInterseccion(pol1.Lineas(i), pol2.Lineas(j), PuntosAux)
+                inter = ObtenerPuntosInterseccion(pol1.Lineas(i), pol2.Lineas(j), PuntosAux) OrElse inter
 
                 tam = ptos.GetUpperBound(0)
                 ReDim Preserve ptos(tam + PuntosAux.Length)

@@ -1,0 +1,112 @@
+Module Geometria
+
+    Function Seg(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double) As Linea
+        Return New Recta(x1, y1, x2, y2)
+    End Function
+
+    Function Arc(ByVal cx As Double, ByVal cy As Double, ByVal r As Double, ByVal ini As Double, ByVal fin As Double) As Linea
+        Return New Arco With {.Centro = Pto(cx, cy), .Radio = r, .AnguloInicio = ini, .AnguloFin = fin}
+    End Function
+
+    Function Cir(ByVal cx As Double, ByVal cy As Double, ByVal r As Double) As Linea
+        Return New Circulo With {.Centro = Pto(cx, cy), .Radio = r}
+    End Function
+
+    Function Pol(ParamArray lineas() As Linea) As Polilinea
+        Return New Polilinea With {.Lineas = lineas}
+    End Function
+
+    ' The 10 x 10 square with a square hole from 3 to 7.
+    Function ConHueco() As Figura
+        Dim f As Figura = Pieza(Contorno(0, 0, 10, 0, 10, 10, 0, 10))
+        f.Interior = {Contorno(3, 3, 7, 3, 7, 7, 3, 7)}
+        Return f
+    End Function
+
+    Function Cortes(ByVal l1 As Linea, ByVal l2 As Linea) As Punto()
+        Dim p(-1) As Punto
+        ObtenerPuntosInterseccion(l1, l2, p)
+        Return p
+    End Function
+
+    ' ptos holds exactly the points given as x, y pairs, in any order.
+    Sub Son(ByVal ptos() As Punto, ParamArray xy() As Double)
+        Assert.Equal(xy.Length \ 2, ptos.Length)
+        For k As Integer = 0 To xy.Length - 1 Step 2
+            Dim x As Double = xy(k), y As Double = xy(k + 1)
+            Assert.Contains(ptos, Function(p) Math.Abs(p.X - x) < 0.000001 AndAlso Math.Abs(p.Y - y) < 0.000001)
+        Next
+    End Sub
+
+End Module
+
+Public Class ObtenerPuntosInterseccionTests
+
+    <Fact>
+    Sub SegmentsCrossAtOnePoint()
+        Son(Cortes(Seg(0, 0, 10, 10), Seg(0, 10, 10, 0)), 5, 5)
+    End Sub
+
+    <Fact>
+    Sub SegmentArcKeepsOnlyTheRootOnTheArc()
+        Son(Cortes(Seg(-10, 3, 10, 3), Arc(0, 0, 5, Math.PI / 2, 3 * Math.PI / 2)), -4, 3)
+    End Sub
+
+    <Fact>
+    Sub VerticalSegmentCircle()
+        Son(Cortes(Seg(3, -10, 3, 10), Cir(0, 0, 5)), 3, 4, 3, -4)
+    End Sub
+
+    <Fact>
+    Sub ArcWrappingPastZeroSegment()
+        Son(Cortes(Arc(0, 0, 5, 3 * Math.PI / 2, Math.PI / 2), Seg(-10, 3, 10, 3)), 4, 3)
+    End Sub
+
+    <Fact>
+    Sub ArcArcOnTheSameRow()
+        Son(Cortes(Arc(0, 0, 5, 0, Math.PI / 2), Arc(6, 0, 5, Math.PI / 2, Math.PI)), 3, 4)
+    End Sub
+
+    <Fact>
+    Sub ArcWrappingPastZeroCircle()
+        Son(Cortes(Arc(0, 0, 5, 5.5, 1), Cir(6, 0, 5)), 3, 4)
+    End Sub
+
+    <Fact>
+    Sub CircleSegmentKeepsTheRootInsideTheSegment()
+        Son(Cortes(Cir(0, 0, 5), Seg(0, 0, 10, 0)), 5, 0)
+    End Sub
+
+    <Fact>
+    Sub CircleArcOnDifferentRows()
+        Son(Cortes(Cir(0, 0, 5), Arc(0, 6, 5, 3, 4)), -4, 3)
+    End Sub
+
+    <Fact>
+    Sub CircleCircle()
+        Son(Cortes(Cir(0, 0, 5), Cir(6, 0, 5)), 3, 4, 3, -4)
+    End Sub
+
+    <Fact>
+    Sub PolylinesGiveEveryCrossing()
+        Dim p(-1) As Punto
+        Assert.True(ObtenerPuntosInterseccion(Pol(Seg(0, 5, 10, 5)), Pol(Seg(2, 0, 2, 10), Seg(8, 0, 8, 10)), p))
+        Son(p, 2, 5, 8, 5)
+    End Sub
+
+    <Fact>
+    Sub PolylineFigureGivesTheCrossingsWithTheHoleToo()
+        Dim p(-1) As Punto
+        Assert.True(ObtenerPuntosInterseccion(Pol(Seg(-1, 5, 11, 5)), ConHueco(), p))
+        Son(p, 0, 5, 10, 5, 3, 5, 7, 5)
+    End Sub
+
+    <Fact>
+    Sub FiguresGiveTheCrossingsOfTheHoleToo()
+        Dim p(-1) As Punto
+        Dim banda As Figura = Pieza(Contorno(-1, 4, 11, 4, 11, 6, -1, 6))
+        Assert.True(ObtenerPuntosInterseccion(ConHueco(), banda, p))
+        Son(p, 0, 4, 0, 6, 10, 4, 10, 6, 3, 4, 3, 6, 7, 4, 7, 6)
+    End Sub
+
+End Class
