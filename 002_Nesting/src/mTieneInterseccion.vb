@@ -863,11 +863,12 @@ Public Module mTieneInterseccion
             r2 = cir.Radio
             DD = d
             Alfa = Math.Acos((Math.Pow(r2, 2) + Math.Pow(DD, 2) - Math.Pow(r1, 2)) / (2 * r2 * DD))
+            If xCentro2 > xCentro1 Then Alfa = Math.PI - Alfa
             xInter1 = xCentro2 + Math.Cos(Alfa) * cir.Radio
             yInter1 = yCentro2 - Math.Sin(Alfa) * cir.Radio
             Alfa = (2 * Math.PI) - Alfa
-            xInter1 = xCentro2 + Math.Cos(Alfa) * cir.Radio
-            yInter1 = yCentro2 - Math.Sin(Alfa) * cir.Radio
+            xInter2 = xCentro2 + Math.Cos(Alfa) * cir.Radio
+            yInter2 = yCentro2 - Math.Sin(Alfa) * cir.Radio
 
         Else
 
@@ -1128,11 +1129,12 @@ Public Module mTieneInterseccion
             DD = d
 
             Alfa = Math.Acos((Math.Pow(r2, 2) + Math.Pow(DD, 2) - Math.Pow(r1, 2)) / (2 * r2 * DD))
+            If xCentro1 > xCentro2 Then Alfa = Math.PI - Alfa
             xInter1 = xCentro1 + Math.Cos(Alfa) * Radio1
             yInter1 = yCentro1 - Math.Sin(Alfa) * Radio1
             Alfa = (2 * Math.PI) - Alfa
-            xInter1 = xCentro1 + Math.Cos(Alfa) * Radio1
-            yInter1 = yCentro1 - Math.Sin(Alfa) * Radio1
+            xInter2 = xCentro1 + Math.Cos(Alfa) * Radio1
+            yInter2 = yCentro1 - Math.Sin(Alfa) * Radio1
 
         Else
             ' No estan sobre la misma fila

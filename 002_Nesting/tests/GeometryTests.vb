@@ -110,3 +110,71 @@ Public Class ObtenerPuntosInterseccionTests
     End Sub
 
 End Class
+
+Public Class TieneInterseccionTests
+
+    <Fact>
+    Sub SegmentsCrossOrNot()
+        Assert.True(TieneInterseccion(Seg(0, 0, 10, 10), Seg(0, 10, 10, 0)))
+        Assert.False(TieneInterseccion(Seg(0, 0, 10, 10), Seg(20, 0, 30, 5)))
+    End Sub
+
+    <Fact>
+    Sub SegmentArcNeedsTheCrossingInTheArcsRange()
+        Assert.True(TieneInterseccion(Seg(-10, 3, 10, 3), Arc(0, 0, 5, Math.PI / 2, 3 * Math.PI / 2)))
+        Assert.False(TieneInterseccion(Seg(-10, 3, 10, 3), Arc(0, 0, 5, Math.PI, 3 * Math.PI / 2)))
+    End Sub
+
+    <Fact>
+    Sub SegmentCircleNeedsTheCrossingInTheSegment()
+        Assert.True(TieneInterseccion(Seg(0, 0, 10, 0), Cir(0, 0, 5)))
+        Assert.False(TieneInterseccion(Seg(0, 0, 1, 1), Cir(0, 0, 5)))
+    End Sub
+
+    <Fact>
+    Sub ArcWrappingPastZeroSegment()
+        Assert.True(TieneInterseccion(Arc(0, 0, 5, 3 * Math.PI / 2, Math.PI / 2), Seg(-10, 3, 10, 3)))
+        Assert.False(TieneInterseccion(Arc(0, 0, 5, 3 * Math.PI / 2, Math.PI / 2), Seg(-10, -3, 0, -3)))
+    End Sub
+
+    <Fact>
+    Sub ArcsOneWrappingPastZero()
+        Assert.True(TieneInterseccion(Arc(0, 0, 5, 5.5, 1), Arc(6, 0, 5, Math.PI / 2, Math.PI)))
+        Assert.False(TieneInterseccion(Arc(0, 0, 5, 5.5, 0.5), Arc(6, 0, 5, Math.PI / 2, Math.PI)))
+    End Sub
+
+    ' The arc's centre and the circle's on one row: crossings (3, 4) and (3, -4).
+    <Fact>
+    Sub ArcCircleSameRowFindsTheSecondCrossing()
+        Assert.True(TieneInterseccion(Arc(6, 0, 5, 3.5, 4.5), Cir(0, 0, 5)))
+    End Sub
+
+    <Fact>
+    Sub ArcCircleSameRowWithTheCircleOnTheRight()
+        Assert.True(TieneInterseccion(Arc(0, 0, 5, 0.8, 1), Cir(6, 0, 5)))
+    End Sub
+
+    <Fact>
+    Sub CircleArcSameRowFindsTheSecondCrossing()
+        Assert.True(TieneInterseccion(Cir(6, 0, 5), Arc(0, 0, 5, 5, 5.5)))
+    End Sub
+
+    <Fact>
+    Sub CircleArcSameRowWithTheArcOnTheRight()
+        Assert.True(TieneInterseccion(Cir(0, 0, 5), Arc(6, 0, 5, 3.5, 4.5)))
+    End Sub
+
+    <Fact>
+    Sub CircleSegment()
+        Assert.True(TieneInterseccion(Cir(0, 0, 5), Seg(0, 0, 10, 0)))
+        Assert.False(TieneInterseccion(Cir(0, 0, 5), Seg(0, 0, 1, 0)))
+    End Sub
+
+    <Fact>
+    Sub CirclesMeetWhenNeitherLiesInsideTheOther()
+        Assert.False(TieneInterseccion(Cir(0, 0, 5), Cir(2, 0, 2)))
+        Assert.True(TieneInterseccion(Cir(0, 0, 5), Cir(3, 0, 2)))
+        Assert.False(TieneInterseccion(Cir(0, 0, 5), Cir(8, 0, 2)))
+    End Sub
+
+End Class
