@@ -1795,11 +1795,8 @@ Public Module MainFunctions
 
         If bMultiTorch Then
 
-            ' With bMultiTorch only diagonal separation gives False: one box wholly above and
-            ' right of the other, or wholly below and left. Boxes apart on one axis only, or
-            ' placed above-left, still give True.
-            If (IsGreaterEqual3(f2.yMin, f1.yMax) And IsGreaterEqual3(f2.xMin, f1.xMax)) _
-                        Or (IsLessEqual3(f2.yMax, f1.yMin) And IsLessEqual3(f2.xMax, f1.xMin)) _
+            If (IsGreaterEqual3(f2.yMin, f1.yMax) Or IsGreaterEqual3(f2.xMin, f1.xMax)) _
+                        Or (IsLessEqual3(f2.yMax, f1.yMin) Or IsLessEqual3(f2.xMax, f1.xMin)) _
                   Or (IsGreaterEqual3(f1.yMin, f2.yMax) And IsGreaterEqual3(f1.xMin, f2.xMax)) _
                         Or (IsLessEqual3(f1.yMax, f2.yMin) And IsLessEqual3(f1.xMax, f2.xMin)) Then
 

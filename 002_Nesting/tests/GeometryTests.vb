@@ -178,3 +178,73 @@ Public Class TieneInterseccionTests
     End Sub
 
 End Class
+
+Public Class HelperTests
+
+    <Fact>
+    Sub PerpendicularPassesThroughThePoint()
+        Dim p As Recta = Perpendicular(New Recta(0, 0, 2, 2), Pto(1, 3))
+        Assert.Equal(-99999, p.A.X, 6)
+        Assert.Equal(99999 + 4, p.A.Y, 6)
+        Assert.Equal(99999, p.B.X, 6)
+        Assert.Equal(-99999 + 4, p.B.Y, 6)
+    End Sub
+
+    <Fact>
+    Sub EstaDentroWithoutMultiTorchAsksForTheBoxInside()
+        Dim grande As Figura = Rectangulo(10, 10)
+        Assert.True(EstaDentro(Pieza(Contorno(2, 2, 5, 2, 5, 5, 2, 5)), grande, False))
+        Assert.False(EstaDentro(Pieza(Contorno(8, 2, 12, 2, 12, 5, 8, 5)), grande, False))
+    End Sub
+
+    <Fact>
+    Sub EstaDentroWithMultiTorchAsksForOverlappingBoxes()
+        Dim a As Figura = Rectangulo(10, 10)
+        Assert.True(EstaDentro(Pieza(Contorno(5, 5, 15, 5, 15, 15, 5, 15)), a, True))
+        Assert.False(EstaDentro(Pieza(Contorno(0, 20, 10, 20, 10, 30, 0, 30)), a, True))
+        Assert.False(EstaDentro(Pieza(Contorno(20, 0, 30, 0, 30, 10, 20, 10)), a, True))
+    End Sub
+
+    <Fact>
+    Sub AreaSheetOfPlacedPartsIsTheirWidth()
+        Dim colocadas() As Figura = {Rectangulo(40, 10)}
+        Assert.Equal(70, AreaSheet(colocadas, Pieza(Contorno(30, 0, 70, 0, 70, 5, 30, 5))), 6)
+    End Sub
+
+    <Fact>
+    Sub AreaSheetOfTwoPartsIsTheirCommonBox()
+        Assert.Equal(750, AreaSheet(Rectangulo(10, 10), Pieza(Contorno(20, 5, 30, 5, 30, 25, 20, 25))), 6)
+    End Sub
+
+    <Fact>
+    Sub PlaceShapePutsTheBoxCornerOnThePoint()
+        Dim f As Figura = Pieza(Contorno(3, -2, 6, -2, 6, 1, 3, 1))
+        PlaceShape(f, 10, 0)
+        Assert.Equal(10, f.xMin, 6)
+        Assert.Equal(0, f.yMin, 6)
+        Assert.Equal(10, f.Exterior.xMin, 6)
+        Assert.Equal(0, f.Exterior.yMin, 6)
+    End Sub
+
+    <Fact>
+    Sub CuadrantesPutsTheAngleInThePointsQuadrant()
+        Assert.Equal(5 * Math.PI / 6, Cuadrantes(Math.PI / 6, -1, 1), 9)
+        Assert.Equal(7 * Math.PI / 6, Cuadrantes(Math.PI / 6, -1, -1), 9)
+        Assert.Equal(11 * Math.PI / 6, Cuadrantes(Math.PI / 6, 1, -1), 9)
+        Assert.Equal(4 * Math.PI / 3, Cuadrantes(2 * Math.PI / 3, -1, -1), 9)
+    End Sub
+
+    <Fact>
+    Sub SimetriaAnguloMirrorsAcrossTheVerticalAxis()
+        Assert.Equal(2 * Math.PI / 3, SimetriaAngulo(Math.PI / 3), 9)
+        Assert.Equal(7 * Math.PI / 4, SimetriaAngulo(5 * Math.PI / 4), 9)
+    End Sub
+
+    <Fact>
+    Sub FormatoNumWritesAPoint()
+        Assert.Equal("3.0", FormatoNum(3))
+        Assert.Equal("-2.125", FormatoNum(-2.125))
+        Assert.Equal("0.33333333", FormatoNum(1 / 3))
+    End Sub
+
+End Class
