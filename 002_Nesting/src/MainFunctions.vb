@@ -2066,7 +2066,7 @@ Public Module MainFunctions
         ElseIf (beta > Math.PI / 2) AndAlso (IsLessEqual3(beta, Math.PI)) Then
             If (IsGreaterEqual3(x, 0) AndAlso IsGreaterEqual3(y, 0)) Then
                 'Primer cuadrante
-                Cuadrantes = (Math.PI / 2) - beta
+                Cuadrantes = Math.PI - beta
             ElseIf (IsLessEqual3(x, 0) AndAlso IsLessEqual3(y, 0)) Then
                 'Tercer cuadrante
                 Cuadrantes = (2 * Math.PI) - beta

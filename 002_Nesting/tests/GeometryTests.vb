@@ -234,6 +234,12 @@ Public Class HelperTests
         Assert.Equal(4 * Math.PI / 3, Cuadrantes(2 * Math.PI / 3, -1, -1), 9)
     End Sub
 
+    ' A point just left of the top of a circle of radius 0.5, within the tolerance of x = 0.
+    <Fact>
+    Sub CuadrantesNearTheTopOfASmallCircle()
+        Assert.Equal(Math.PI / 2, Cuadrantes(Math.Acos(-0.0016), -0.0008, 0.5), 2)
+    End Sub
+
     <Fact>
     Sub SimetriaAnguloMirrorsAcrossTheVerticalAxis()
         Assert.Equal(2 * Math.PI / 3, SimetriaAngulo(Math.PI / 3), 9)
