@@ -179,6 +179,58 @@ Public Class TieneInterseccionTests
 
 End Class
 
+' ResolveIntersect(a, b): how far a must rise to clear b.
+Public Class ResolveIntersectTests
+
+    <Fact>
+    Sub SegmentUnderSegment()
+        Assert.Equal(3, ResolveIntersect(Seg(0, 0, 10, 0), Seg(2, 3, 8, 3)), 6)
+    End Sub
+
+    ' The arc runs from (4, -3) over the top to (-4, -3), passing angle 0.
+    <Fact>
+    Sub SegmentUnderArcWrappingPastZero()
+        Dim t As Double = Math.Atan(0.75)
+        Assert.Equal(5, ResolveIntersect(Seg(-10, 0, 10, 0), Arc(0, 0, 5, 2 * Math.PI - t, Math.PI + t)), 6)
+    End Sub
+
+    <Fact>
+    Sub SegmentUnderCircle()
+        Assert.Equal(5, ResolveIntersect(Seg(-10, 0, 10, 0), Cir(0, 2, 3)), 6)
+    End Sub
+
+    <Fact>
+    Sub ArcWrappingPastZeroUnderSegment()
+        Assert.Equal(2, ResolveIntersect(Arc(0, 5, 5, Math.PI, 0), Seg(-10, 2, 10, 2)), 6)
+    End Sub
+
+    <Fact>
+    Sub ArcUnderArc()
+        Assert.Equal(3, ResolveIntersect(Arc(0, 0, 5, 0, Math.PI), Arc(0, 3, 5, Math.PI, 0)), 6)
+    End Sub
+
+    <Fact>
+    Sub ArcAroundCircle()
+        Assert.Equal(4, ResolveIntersect(Arc(0, 0, 5, Math.PI, 0), Cir(0, -3, 2)), 6)
+    End Sub
+
+    <Fact>
+    Sub CircleUnderSegment()
+        Assert.Equal(7, ResolveIntersect(Cir(0, 0, 5), Seg(-10, 2, 10, 2)), 6)
+    End Sub
+
+    <Fact>
+    Sub CircleUnderArc()
+        Assert.Equal(8, ResolveIntersect(Cir(0, 0, 2), Arc(0, 1, 5, 0, Math.PI)), 6)
+    End Sub
+
+    <Fact>
+    Sub CircleUnderCircle()
+        Assert.Equal(11, ResolveIntersect(Cir(0, 0, 5), Cir(6, 3, 5)), 6)
+    End Sub
+
+End Class
+
 Public Class HelperTests
 
     <Fact>
