@@ -20,11 +20,13 @@ Public Class NestingTests
 
     <Fact>
     Sub BottomLeftFillColLeavesOutAPartTooBigForTheSheet()
-        Preparar(Rectangulo(150, 10, 1, 5), Rectangulo(20, 20))
+        Preparar(Rectangulo(150, 10, 1, 5), Rectangulo(20, 20, 3, 5))
         Dim sol() As Figura = Nothing
         BottomLeftFillCol(Shapes, New Chapa With {.Largo = 100, .Ancho = 100}, sol, False)
 
-        Assert.Equal(2, Assert.Single(sol).Tipo)
+        Assert.Equal(3, sol.Length)
+        Assert.All(sol, Sub(f) Assert.Equal(2, f.Tipo))
+        DentroYSinSolapes(sol, 0, 100, 0, 100)
     End Sub
 
     <Fact>
