@@ -308,8 +308,8 @@ Public Module MainFunctions
         Dim sizeSheet As Integer
         Dim nSheet As Integer
         Dim out As Boolean
-        ' bandera goes False when a column places nothing and True when one places a part. Later
-        ' columns of the same Tipo are skipped while it is False, until the Tipo changes.
+        ' bandera goes False when a column places nothing. Later columns of the same Tipo are then
+        ' skipped until the Tipo changes.
         Dim bandera As Boolean
 
         maxAreaNorm = 0
