@@ -25,7 +25,7 @@ namespace DeleteRowsFromDB
         /// </summary>
         public static void ConectarBD(string nombreBaseDatos)
         {
-            string connectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" + nombreBaseDatos;
+            string connectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=\"" + nombreBaseDatos + "\"";
             try
             {
                 DBConnection.con = new OleDbConnection(connectionString);

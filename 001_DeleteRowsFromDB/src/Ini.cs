@@ -48,6 +48,11 @@ namespace DeleteRowsFromDB
         {
             string Mfr = "";
             Mfr = LeerIni("MANUFACTURER", "Manufacturer");
+            // With no manufacturer configured every row would go, so nothing is deleted.
+            if (Mfr.Length == 0)
+            {
+                return;
+            }
             // The name is upper-cased and single quotes are doubled so it can sit inside a quoted
             // SQL literal.
             string safeMfr = Strings.Replace(Strings.UCase(Mfr), "'", "''", 1, -1, CompareMethod.Binary);

@@ -80,6 +80,31 @@ namespace DeleteRowsFromDB.Tests
         }
 
         [Fact]
+        public void NoManufacturerConfiguredDeletesNothing()
+        {
+            string baseDir = MakeBase("");
+            string db = Path.Combine(baseDir, "Technology Table.mdb");
+            using (var con = Open(db))
+            {
+                new SqliteCommand(@"
+                    CREATE TABLE TechnologyTable (ID INTEGER PRIMARY KEY, MachineManufacturer TEXT);
+                    CREATE TABLE MachineFeatures (ID INTEGER PRIMARY KEY, MachineManufacturer TEXT);
+                    INSERT INTO TechnologyTable (MachineManufacturer) VALUES ('Acme Cutting'), ('Nordic Torch');
+                    INSERT INTO MachineFeatures (MachineManufacturer) VALUES ('Acme Cutting');", con).ExecuteNonQuery();
+            }
+
+            var (exitCode, output) = RunProgram(baseDir);
+
+            Assert.True(exitCode == 0, output);
+            using (var con = Open(db))
+            {
+                Assert.Equal(new[] { "Acme Cutting", "Nordic Torch" }, Column(con, "SELECT MachineManufacturer FROM TechnologyTable ORDER BY ID"));
+                Assert.Equal(new[] { "Acme Cutting" }, Column(con, "SELECT MachineManufacturer FROM MachineFeatures ORDER BY ID"));
+            }
+            Directory.Delete(baseDir, true);
+        }
+
+        [Fact]
         public void MissingDatabaseFailsAndCreatesNoFile()
         {
             string baseDir = MakeBase("Acme Cutting");
