@@ -38,26 +38,25 @@ Partial Module mObtenerPuntosInterseccion
 
         ' For a vertical line x is fixed at that line's X, and y is taken from the equation of the
         ' other line.
-        If Double.IsInfinity(m1) Then 'recta 1 paralela al eje y
+        If Double.IsInfinity(m1) AndAlso Double.IsInfinity(m2) Then
+            ' Both vertical: rec1's A end, or the nearest end of rec2 when A lies off rec2; the
+            ' range tests below decide whether that point is on both.
+            sc = X1A
+            tc = Math.Min(Math.Max(Y1A, Math.Min(Y2A, Y2B)), Math.Max(Y2A, Y2B))
+        ElseIf Double.IsInfinity(m1) Then 'recta 1 paralela al eje y
             sc = X1A
             tc = m2 * X1A + n2
         ElseIf Double.IsInfinity(m2) Then 'recta 2 paralela al eje y
             sc = X2A
             tc = m1 * X2A + n1
         Else
-            ' If the slopes are equal within IsEqual3, coincident lines report a single point, the
-            ' A end of rec1, rather than the shared stretch. Parallel lines that do not coincide
-            ' return False.
+            ' If the slopes are equal within IsEqual3, coincident lines report a single point of the
+            ' shared stretch rather than the stretch: the A end of rec1, or the nearest end of rec2
+            ' when A lies off rec2. Segments apart along the line and parallel lines that do not
+            ' coincide return False.
             If IsEqual3(m1, m2) Then
                 If IsEqual3(n1, n2) Then 'las rectas coinciden
-                    ' Ptos is replaced here, not appended to, so callers pass an empty array.
-                    ReDim Ptos(0)
-                    Dim ptoaux As Punto
-                    ptoaux = New Punto
-                    ptoaux.X = Math.Round(X1A, 8)
-                    ptoaux.Y = Math.Round(Y1A, 8)
-                    Ptos(0) = ptoaux
-                    Return True
+                    sc = Math.Min(Math.Max(X1A, Math.Min(X2A, X2B)), Math.Max(X2A, X2B))
                 Else
                     Return False
                 End If

@@ -37,9 +37,8 @@ Partial Module mObtenerPuntosInterseccion
             x2 = AxisX0
             'segun formula del circulo
             dis = r ^ 2 - ((x1 - xc) ^ 2)
-            ' Only a negative dis returns here. When dis = 0 both roots equal yc, and the same
-            ' point can be appended twice.
-            If dis < 0 Then
+            ' As in the sloped case below, tangency (dis near zero) reports no crossing.
+            If IsLessEqual(dis, 0, mTolerance) Then
                 Return False
             End If
             y1 = Math.Sqrt(dis) + yc

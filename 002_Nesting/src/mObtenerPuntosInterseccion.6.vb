@@ -48,6 +48,11 @@ Partial Module mObtenerPuntosInterseccion
             ' Angle at arc2's centre between the line to arc1's centre and the crossing point. For
             ' r1 = r2 = 5 and dd = 6: cos = 36/60 = 0.6.
             AngAux1 = Math.Acos((r2 ^ 2 + dd ^ 2 - r1 ^ 2) / (2 * r2 * dd))
+            ' A circle inside the other or concentric gives no angle, and circles that touch give 0
+            ' or pi: no crossing, as the discriminant test of the other branch finds.
+            If Double.IsNaN(AngAux1) OrElse IsEqual(Math.Sin(AngAux1), 0) Then
+                Return False
+            End If
 
             If xc2 > xc1 Then
                 ' Continuing that example with xc1 = 0 and xc2 = 6: the angle becomes π - 0.927,
@@ -103,7 +108,7 @@ Partial Module mObtenerPuntosInterseccion
                     IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
                 match_h_x_trans = True
             End If
-        ElseIf Not (AngAux1 < arc1.AnguloInicio AndAlso AngAux1 > arc1.AnguloFin) Then
+        ElseIf Not (IsLess(AngAux1, arc1.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc1.AnguloFin, ToleranceSmall)) Then
             match_h_x_trans = True
         End If
         ' Here match_v_x_trans records whether h lies on arc2.
@@ -216,6 +221,11 @@ Partial Module mObtenerPuntosInterseccion
             r2 = cir.Radio
             dd = dis2
             AngAux1 = Math.Acos((r2 ^ 2 + dd ^ 2 - r1 ^ 2) / (2 * r2 * dd))
+            ' A circle inside the other or concentric gives no angle, and circles that touch give 0
+            ' or pi: no crossing, as the discriminant test of the other branch finds.
+            If Double.IsNaN(AngAux1) OrElse IsEqual(Math.Sin(AngAux1), 0) Then
+                Return False
+            End If
 
             If xc1 > xc2 Then
                 AngAux1 = Math.PI - AngAux1

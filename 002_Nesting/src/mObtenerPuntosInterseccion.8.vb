@@ -45,6 +45,11 @@ Partial Module mObtenerPuntosInterseccion
             ' Angle at the arc's centre. For r1 = r2 = 5 and a centre distance of 6, cos = 36/60 =
             ' 0.6.
             AngAux1 = Math.Acos((r2 ^ 2 + dd ^ 2 - r1 ^ 2) / (2 * r2 * dd))
+            ' A circle inside the other or concentric gives no angle, and circles that touch give 0
+            ' or pi: no crossing, as the discriminant test of the other branch finds.
+            If Double.IsNaN(AngAux1) OrElse IsEqual(Math.Sin(AngAux1), 0) Then
+                Return False
+            End If
 
             If xc2 > xc1 Then
                 AngAux1 = Math.PI - AngAux1

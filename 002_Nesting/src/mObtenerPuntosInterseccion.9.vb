@@ -2,8 +2,8 @@ Imports BasicEntities
 Partial Module mObtenerPuntosInterseccion
 
     ''' <summary>
-    ''' Every call that passes the distance and discriminant checks appends exactly two points, v
-    ''' first and then h, and returns True.
+    ''' Every call that passes the distance, angle and discriminant checks appends exactly two
+    ''' points, v first and then h, and returns True.
     ''' </summary>
     Public Function ObtenerPuntosInterseccion(ByVal cir1 As Circulo, ByVal cir2 As Circulo, _
                                               ByRef ptos() As Punto) As Boolean
@@ -41,6 +41,11 @@ Partial Module mObtenerPuntosInterseccion
             dd = dis2
             'se calcula el angulo del triangulo
             AngAux1 = Math.Acos((r2 ^ 2 + dd ^ 2 - r1 ^ 2) / (2 * r2 * dd))
+            ' A circle inside the other or concentric gives no angle, and circles that touch give 0
+            ' or pi: no crossing, as the discriminant test of the other branch finds.
+            If Double.IsNaN(AngAux1) OrElse IsEqual(Math.Sin(AngAux1), 0) Then
+                Return False
+            End If
             'si xc2 es mayor que xc1 se obtiene supl del angulo
             If xc2 > xc1 Then
                 AngAux1 = Math.PI - AngAux1
@@ -80,8 +85,6 @@ Partial Module mObtenerPuntosInterseccion
             h_y = (m * h_x) + x_trans
             v_y = (m * v_x) + x_trans
         End If
-        ' The same-Y branch has no tangency check. Circles just touching give an angle of 0, so
-        ' two equal points are appended.
         ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
         ptos(ptos.GetUpperBound(0)) = New Punto
         ptos(ptos.GetUpperBound(0)).X = v_x

@@ -83,7 +83,8 @@ Public Module mTieneInterseccion
             RecA2 = (yRecta2 - yRecta1) / (xRecta2 - xRecta1)
         End If
         ' Two horizontal segments are settled before RecB2 is needed: they must share y, and then
-        ' True means some endpoint of rec1 lies within rec2's x range.
+        ' True means some endpoint of rec1 lies within rec2's x range, or rec2's A end within
+        ' rec1's.
         Dim xInter, yInter As Double
 
         'Evaluo las dos posibilidades en que no se corten en un punto
@@ -97,8 +98,10 @@ Public Module mTieneInterseccion
                 (IsGreaterEqual3(xRecta1, rec1.A.X) And IsLessEqual3(xRecta2, rec1.A.X)) Or
                 (IsGreaterEqual3(xRecta2, rec1.A.X) And IsLessEqual3(xRecta1, rec1.A.X)) Or
                 (IsGreaterEqual3(xRecta1, rec1.B.X) And IsLessEqual3(xRecta2, rec1.B.X)) Or
-                (IsGreaterEqual3(xRecta2, rec1.B.X) And IsLessEqual3(xRecta1, rec1.B.X)) Then
-                'algún extremo de rec1 está dentro del segmento rec2
+                (IsGreaterEqual3(xRecta2, rec1.B.X) And IsLessEqual3(xRecta1, rec1.B.X)) Or
+                (IsGreaterEqual3(xRecta1, rec1.A.X) And IsLessEqual3(xRecta1, rec1.B.X)) Or
+                (IsGreaterEqual3(xRecta1, rec1.B.X) And IsLessEqual3(xRecta1, rec1.A.X)) Then
+                'algún extremo de rec1 está dentro del segmento rec2, o rec2 dentro de rec1
                 '2b
                 Return True
             Else
@@ -118,7 +121,12 @@ Public Module mTieneInterseccion
         ' rec1 vertical: x is rec1's, and y comes from rec2's point-slope form so the infinite
         ' RecB1 is not used. Example: rec1 at x = 2, rec2 through (0, 0) with slope 1: point (2,
         ' 2).
-        If Double.IsInfinity(RecA1) Then
+        If Double.IsInfinity(RecA1) AndAlso Double.IsInfinity(RecA2) Then
+            ' Both vertical: rec1's A end, or the nearest end of rec2 when A lies off rec2; the
+            ' range tests below decide whether that point is on both.
+            xInter = rec1.A.X
+            yInter = Math.Min(Math.Max(rec1.A.Y, Math.Min(yRecta1, yRecta2)), Math.Max(yRecta1, yRecta2))
+        ElseIf Double.IsInfinity(RecA1) Then
             xInter = rec1.A.X
             yInter = RecA2 * (rec1.A.X - xRecta1) + yRecta1
             '3
@@ -128,11 +136,14 @@ Public Module mTieneInterseccion
             '4
         Else
             ' Equal slopes mean parallel lines. Equal intercepts continue to the range tests as
-            ' collinear; different intercepts cannot meet.
+            ' collinear, with rec1's A end or the nearest end of rec2; different intercepts cannot
+            ' meet.
             If IsEqual3(RecA1, RecA2) Then
                 '2
                 If IsEqual3(RecB1, RecB2) Then
                     '2a
+                    xInter = Math.Min(Math.Max(rec1.A.X, Math.Min(xRecta1, xRecta2)), Math.Max(xRecta1, xRecta2))
+                    yInter = RecA1 * xInter + RecB1
                     ' continua
                 Else
                     '2c
@@ -405,12 +416,15 @@ Public Module mTieneInterseccion
 
             C = -RecB * 2 * yCirc + Math.Pow(RecB, 2) + Math.Pow(xCirc, 2) + Math.Pow(yCirc, 2) - Math.Pow(Radio, 2)
 
-            ' A discriminant that rounds to exactly zero (tangent) returns True at once, before
-            ' the segment range tests below.
+            ' A discriminant that rounds to exactly zero (tangent) gives the one touching point,
+            ' which the segment range tests below must accept.
             If Math.Round(Math.Pow(B, 2) - 4 * A * C, 8) < 0.0# Then
                 Return False
             ElseIf Math.Round(Math.Pow(B, 2) - 4 * A * C, 8) = 0.0# Then
-                Return True
+                x1Inter = -B / (2 * A)
+                x2Inter = x1Inter
+                y1Inter = RecA * x1Inter + RecB
+                y2Inter = y1Inter
             Else
                 Root = Math.Sqrt(Math.Pow(B, 2) - 4 * A * C)
                 x1Inter = (-B + Root) / (2 * A)
@@ -644,6 +658,8 @@ Public Module mTieneInterseccion
             DD = d
 
             Alfa = Math.Acos((Math.Pow(r2, 2) + Math.Pow(DD, 2) - Math.Pow(r1, 2)) / (2 * r2 * DD))
+            ' A circle inside the other or concentric gives no angle: the circles do not meet.
+            If Double.IsNaN(Alfa) Then Return False
             If xCentro2 > xCentro1 Then
                 Alfa = Math.PI - Alfa
             End If
@@ -863,6 +879,8 @@ Public Module mTieneInterseccion
             r2 = cir.Radio
             DD = d
             Alfa = Math.Acos((Math.Pow(r2, 2) + Math.Pow(DD, 2) - Math.Pow(r1, 2)) / (2 * r2 * DD))
+            ' A circle inside the other or concentric gives no angle: the circles do not meet.
+            If Double.IsNaN(Alfa) Then Return False
             If xCentro2 > xCentro1 Then Alfa = Math.PI - Alfa
             xInter1 = xCentro2 + Math.Cos(Alfa) * cir.Radio
             yInter1 = yCentro2 - Math.Sin(Alfa) * cir.Radio
@@ -1051,7 +1069,10 @@ Public Module mTieneInterseccion
                 Return False
             ElseIf Math.Round(Math.Pow(B, 2) - 4 * A * C, 8) = 0.0# Then
                 'Existe una sola interseccion... O la recta es tangente al circulo
-                Return True
+                x1Inter = -B / (2 * A)
+                x2Inter = x1Inter
+                y1Inter = RecA * x1Inter + RecB
+                y2Inter = y1Inter
             Else
 
                 Root = Math.Sqrt(Math.Pow(B, 2) - 4 * A * C)
@@ -1129,6 +1150,8 @@ Public Module mTieneInterseccion
             DD = d
 
             Alfa = Math.Acos((Math.Pow(r2, 2) + Math.Pow(DD, 2) - Math.Pow(r1, 2)) / (2 * r2 * DD))
+            ' A circle inside the other or concentric gives no angle: the circles do not meet.
+            If Double.IsNaN(Alfa) Then Return False
             If xCentro1 > xCentro2 Then Alfa = Math.PI - Alfa
             xInter1 = xCentro1 + Math.Cos(Alfa) * Radio1
             yInter1 = yCentro1 - Math.Sin(Alfa) * Radio1

@@ -47,6 +47,13 @@ Public Class ObtenerPuntosInterseccionTests
         Son(Cortes(Seg(0, 0, 10, 10), Seg(0, 10, 10, 0)), 5, 5)
     End Sub
 
+    ' On one line: a point of the shared stretch, none when they lie apart along it.
+    <Fact>
+    Sub CollinearSegments()
+        Son(Cortes(Seg(0, 0, 6, 6), Seg(5, 5, 8, 8)), 5, 5)
+        Son(Cortes(Seg(0, 0, 2, 2), Seg(5, 5, 8, 8)))
+    End Sub
+
     <Fact>
     Sub SegmentArcKeepsOnlyTheRootOnTheArc()
         Son(Cortes(Seg(-10, 3, 10, 3), Arc(0, 0, 5, Math.PI / 2, 3 * Math.PI / 2)), -4, 3)
@@ -87,6 +94,21 @@ Public Class ObtenerPuntosInterseccionTests
         Son(Cortes(Cir(0, 0, 5), Cir(6, 0, 5)), 3, 4, 3, -4)
     End Sub
 
+    ' Centres on one row, one circle inside the other or both concentric: no crossing.
+    <Fact>
+    Sub NestedCirclesOnTheSameRowGiveNoPoint()
+        Son(Cortes(Arc(0, 0, 10, 5, 1), Arc(0, 0, 2, 5, 1)))
+        Son(Cortes(Arc(0, 0, 10, 5, 1), Cir(1, 0, 2)))
+        Son(Cortes(Cir(1, 0, 2), Arc(0, 0, 10, 5, 1)))
+        Son(Cortes(Cir(0, 0, 10), Cir(1, 0, 2)))
+    End Sub
+
+    ' As on different rows, arcs that only touch give no crossing.
+    <Fact>
+    Sub ArcsTouchingOnTheSameRowGiveNoPoint()
+        Son(Cortes(Arc(0, 0, 5, 5.5, 1), Arc(10, 0, 5, 2, 4)))
+    End Sub
+
     <Fact>
     Sub PolylinesGiveEveryCrossing()
         Dim p(-1) As Punto
@@ -120,6 +142,14 @@ Public Class TieneInterseccionTests
     End Sub
 
     <Fact>
+    Sub CollinearSegmentsMeetWhereTheyOverlap()
+        Assert.True(TieneInterseccion(Seg(0, 0, 10, 0), Seg(2, 0, 5, 0)))
+        Assert.True(TieneInterseccion(Seg(0, 0, 6, 6), Seg(5, 5, 8, 8)))
+        Assert.True(TieneInterseccion(Seg(2, 0, 2, 5), Seg(2, 3, 2, 8)))
+        Assert.False(TieneInterseccion(Seg(2, 0, 2, 5), Seg(2, 6, 2, 8)))
+    End Sub
+
+    <Fact>
     Sub SegmentArcNeedsTheCrossingInTheArcsRange()
         Assert.True(TieneInterseccion(Seg(-10, 3, 10, 3), Arc(0, 0, 5, Math.PI / 2, 3 * Math.PI / 2)))
         Assert.False(TieneInterseccion(Seg(-10, 3, 10, 3), Arc(0, 0, 5, Math.PI, 3 * Math.PI / 2)))
@@ -129,6 +159,9 @@ Public Class TieneInterseccionTests
     Sub SegmentCircleNeedsTheCrossingInTheSegment()
         Assert.True(TieneInterseccion(Seg(0, 0, 10, 0), Cir(0, 0, 5)))
         Assert.False(TieneInterseccion(Seg(0, 0, 1, 1), Cir(0, 0, 5)))
+        ' On the tangent at (0, 5): only a segment through that point touches.
+        Assert.True(TieneInterseccion(Seg(-3, 5, 3, 5), Cir(0, 0, 5)))
+        Assert.False(TieneInterseccion(Seg(10, 5, 20, 5), Cir(0, 0, 5)))
     End Sub
 
     <Fact>
@@ -168,6 +201,14 @@ Public Class TieneInterseccionTests
     Sub CircleSegment()
         Assert.True(TieneInterseccion(Cir(0, 0, 5), Seg(0, 0, 10, 0)))
         Assert.False(TieneInterseccion(Cir(0, 0, 5), Seg(0, 0, 1, 0)))
+        Assert.False(TieneInterseccion(Cir(0, 0, 5), Seg(10, 5, 20, 5)))
+    End Sub
+
+    <Fact>
+    Sub NestedCirclesOnTheSameRowDoNotMeet()
+        Assert.False(TieneInterseccion(Arc(0, 0, 10, 5, 1), Arc(0, 0, 2, 5, 1)))
+        Assert.False(TieneInterseccion(Arc(0, 0, 10, 5, 1), Cir(1, 0, 2)))
+        Assert.False(TieneInterseccion(Cir(1, 0, 2), Arc(0, 0, 10, 5, 1)))
     End Sub
 
     <Fact>
