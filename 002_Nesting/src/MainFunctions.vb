@@ -556,9 +556,10 @@ Public Module MainFunctions
         Next
 
         sol = sheet
-        ' maxAreaNorm is reset for every column, so this is the best score of the last column. It
-        ' is Double.MinValue when that column placed nothing and 0 when fig has no columns.
-        BottomLeftFillCol = maxAreaNorm
+        ' The score of the whole layout: placed area per unit of the width it spans. With nothing
+        ' placed it is the last column's maxAreaNorm: Double.MinValue, or 0 when fig has no
+        ' columns.
+        BottomLeftFillCol = If(nSheet = 0, maxAreaNorm, areaSum / AreaSheet(sheet, Nothing))
 
         Exit Function
 
@@ -719,7 +720,7 @@ Public Module MainFunctions
         Next
 
         sol = sheet
-        BottomLeftFillRow = maxAreaNorm
+        BottomLeftFillRow = If(nSheet = 0, maxAreaNorm, areaSum / AreaSheet(sheet, Nothing))
 
         Exit Function
 
@@ -1335,7 +1336,7 @@ Public Module MainFunctions
 
                 'Si la figura no cabe en el remanente
 
-            ElseIf (Not orden) And (s.yMax < f1.Exterior.yMax) Then
+            ElseIf (Not orden) And (FiguraRemanente.yMax < f1.Exterior.yMax) Then
 
                 ' Without orden, a part reaching above the remnant keeps the caller looping.
                 ResolveIntersectingPrimitivesRemnant = True
@@ -1444,7 +1445,6 @@ Public Module MainFunctions
                         Dim linea2 As Linea = Polilinea2.Lineas(y)
 
                         If TieneInterseccion(Polilinea1.Lineas(x), linea2) Then
-                            bSolapamiento = True
                             Xs = ResolveIntersect(Polilinea1.Lineas(x), linea2)
 
                             ' An unbounded result and a negative one both mean no move. A positive
@@ -1461,11 +1461,10 @@ Public Module MainFunctions
                                 Xs = 0
                             End If
 
-                            ' The flag follows the last crossing pair: a zero shift clears it even
-                            ' when an earlier pair already moved f1.
-                            If Xs = 0 Then
-                                bSolapamiento = False
-                            Else
+                            ' The flag is set by any pair that moves f1; a zero shift leaves it as
+                            ' it is.
+                            If Xs <> 0 Then
+                                bSolapamiento = True
                                 f1.Desplazar(0, Xs)
                             End If
                         End If
@@ -1494,7 +1493,6 @@ Public Module MainFunctions
                         Else
 
                             If TieneInterseccion(Polilinea1.Lineas(x), f2.Interior(j).Lineas(q)) Then
-                                bSolapamiento = True
                                 Xs = ResolveIntersect(Polilinea1.Lineas(x), f2.Interior(j).Lineas(q))
 
 
@@ -1510,9 +1508,8 @@ Public Module MainFunctions
                                     Xs = 0
                                 End If
 
-                                If Xs = 0 Then
-                                    bSolapamiento = False
-                                Else
+                                If Xs <> 0 Then
+                                    bSolapamiento = True
                                     f1.Desplazar(0, Xs)
                                 End If
 
@@ -1858,17 +1855,16 @@ Public Module MainFunctions
             Case 1 ' Vecino intercambiando 2 figuras de la secuencia
 
                 ReDim aux(1)
-                ReDim aux2(1)
+                ReDim aux2(order.GetUpperBound(0))
 
-                For j As Integer = 0 To 1 Step 1
+                For j As Integer = 0 To order.GetUpperBound(0) Step 1
                     aux2(j) = j
                 Next
 
                 For j As Integer = 0 To 1 Step 1
 
-                    ' Aleatorio(1) and Aleatorio(0) both return 1, so aux ends as {0, 1}: imi 0
-                    ' and ifi 1.
-                    rec = Aleatorio(aux2.GetUpperBound(0))
+                    ' Two different columns drawn from all of them: imi, then ifi.
+                    rec = Aleatorio(aux2.GetUpperBound(0) + 1)
 
                     aux(j) = aux2(rec - 1)
 
@@ -1909,15 +1905,15 @@ Public Module MainFunctions
             Case 2 ' 2 opt swap
 
                 ReDim aux(1)
-                ReDim aux2(1)
+                ReDim aux2(order.GetUpperBound(0))
 
-                For j As Integer = 0 To 1 Step 1
+                For j As Integer = 0 To order.GetUpperBound(0) Step 1
                     aux2(j) = j
                 Next
 
                 For j As Integer = 0 To 1 Step 1
 
-                    rec = Aleatorio(aux2.GetUpperBound(0))
+                    rec = Aleatorio(aux2.GetUpperBound(0) + 1)
 
                     aux(j) = aux2(rec - 1)
 
@@ -2004,12 +2000,13 @@ Public Module MainFunctions
 
     ''' <summary>
     ''' Copies column orig into slot dest only when the slot is empty or the Tipo at orig differs
-    ''' from the Tipo order holds at dest. Each Figura is duplicated with Copiar. order(orig) must
-    ''' not have more entries than vec(dest).
+    ''' from the Tipo order holds at dest. Each Figura is duplicated with Copiar, and the slot takes
+    ''' the length of order(orig).
     ''' </summary>
     Private Sub CopiarFiguraSheet(ByRef order()() As Figura, ByRef vec()() As Figura, ByVal orig As Integer, ByVal dest As Integer)
 
         If vec(dest)(0) Is Nothing OrElse Not (order(orig)(0).Tipo = order(dest)(0).Tipo) Then
+            ReDim vec(dest)(order(orig).GetUpperBound(0))
             For z As Integer = 0 To order(orig).GetUpperBound(0) Step 1
 
 

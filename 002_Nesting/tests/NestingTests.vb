@@ -29,6 +29,32 @@ Public Class NestingTests
         DentroYSinSolapes(sol, 0, 100, 0, 100)
     End Sub
 
+    ' The strip, last by area, fits in neither direction; the three squares stand in one column.
+    <Fact>
+    Sub TheScoreIsTheWholeLayoutsWhenTheLastColumnPlacesNothing()
+        Dim chapa As New Chapa With {.Largo = 100, .Ancho = 100}
+        Dim sol() As Figura = Nothing
+        Preparar(Rectangulo(20, 20, 3, 5), Rectangulo(150, 1, 1, 5))
+        Assert.Equal(60, BottomLeftFillCol(Shapes, chapa, sol, False), 6)
+        Assert.Equal(3, sol.Length)
+
+        Preparar(Rectangulo(20, 20, 3, 5), Rectangulo(150, 1, 1, 5))
+        Assert.Equal(60, BottomLeftFillRow(Shapes, chapa, sol, False), 6)
+        Assert.Equal(3, sol.Length)
+    End Sub
+
+    ' Two right triangles against x = 0: with no padding, the pairs met after the first move
+    ' need no shift.
+    <Fact>
+    Sub ResolveIntersectingPrimitivesSaysSoWhenItMovedThePart()
+        Preparar()
+        desply = 0
+        Dim f1 As Figura = Pieza(Contorno(0, 2, 7, 2, 0, 8))
+
+        Assert.True(ResolveIntersectingPrimitives(f1, Pieza(Contorno(0, 3, 3, 6, 0, 6))))
+        Assert.True(f1.yMin > 2)
+    End Sub
+
     <Fact>
     Sub ACancelledWorkerEndsThePlacementWithZero()
         Preparar(Rectangulo(100, 50, 2), Rectangulo(40, 20, 3))

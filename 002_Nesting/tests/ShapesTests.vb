@@ -64,6 +64,18 @@ Public Class ShapesTests
         Next
     End Sub
 
+    ' Column lengths 1 and 4: a moved or swapped column keeps all its rotations.
+    <Fact>
+    Sub GenerarVecinosMovesColumnsOfDifferentLengths()
+        Preparar(Rectangulo(50, 10, 1, 5), Rectangulo(40, 10))
+        For opt As Integer = 1 To 2
+            Dim vecino()() As Figura = GenerarVecinos(Shapes, opt)
+
+            Assert.Equal({2, 1}, vecino.Select(Function(c) c(0).Tipo))
+            Assert.Equal({4, 1}, vecino.Select(Function(c) c.Length))
+        Next
+    End Sub
+
     <Fact>
     Sub SelectOperatorGivesOneToFive()
         Dim vistos As New HashSet(Of Integer)
