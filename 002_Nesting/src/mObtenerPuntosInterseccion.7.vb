@@ -34,8 +34,8 @@ Partial Module mObtenerPuntosInterseccion
             dis = cir.Radio ^ 2 - ((x1 - xc) ^ 2)
 
 
-            ' Unlike the Recta-Circulo overload, a tangent vertical segment, where dis is near
-            ' zero, returns False here.
+            ' As in the Recta-Circulo overload, a tangent vertical segment, where dis is near
+            ' zero, returns False.
             If IsLessEqual(dis, 0, mTolerance) Then
                 Return False
             End If
