@@ -12,12 +12,12 @@ Partial Module mObtenerPuntosInterseccion
         Dim b As Double
         Dim d, e, f As Double
 
-        Dim AxisA0, AxisB0, Ax, Ay As Double
+        Dim x1A, y1A, x1B, y1B As Double
 
-        AxisA0 = rec.A.X
-        AxisB0 = rec.A.Y
-        Ax = rec.B.X
-        Ay = rec.B.Y
+        x1A = rec.A.X
+        y1A = rec.A.Y
+        x1B = rec.B.X
+        y1B = rec.B.Y
         'circulo
         Dim xc As Double
         Dim yc As Double
@@ -26,9 +26,9 @@ Partial Module mObtenerPuntosInterseccion
         yc = arc.Centro.Y
 
         ' A vertical segment gives an infinite slope, which the IsInfinity branch below handles.
-        a = (Ay - AxisB0) / (Ax - AxisA0)       'pendiente de la recta
+        a = (y1B - y1A) / (x1B - x1A)       'pendiente de la recta
 
-        b = AxisB0 - a * AxisA0
+        b = y1A - a * x1A
 
         Dim solutions As Boolean = False
 
@@ -37,8 +37,8 @@ Partial Module mObtenerPuntosInterseccion
 
         If Double.IsInfinity(a) Then
             'recta paralela al eje y
-            x1 = AxisA0
-            x2 = AxisA0
+            x1 = x1A
+            x2 = x1A
 
             dis = arc.Radio ^ 2 - ((x1 - xc) ^ 2)
             ' The tangent test here uses mTolerance, where the Recta-Arco overload uses
@@ -81,10 +81,10 @@ Partial Module mObtenerPuntosInterseccion
         Dim angulo As Double
 
         'sabemos que los puntos de corte estan en el rango del segmento
-        If IsLessEqual3(x1, AxisA0) AndAlso IsGreaterEqual3(x1, Ax) OrElse
-            IsLessEqual3(x1, Ax) AndAlso IsGreaterEqual3(x1, AxisA0) Then
-            If IsLessEqual3(y1, AxisB0) AndAlso IsGreaterEqual3(y1, Ay) OrElse
-                 IsLessEqual3(y1, Ay) AndAlso IsGreaterEqual3(y1, AxisB0) Then
+        If IsLessEqual3(x1, x1A) AndAlso IsGreaterEqual3(x1, x1B) OrElse
+            IsLessEqual3(x1, x1B) AndAlso IsGreaterEqual3(x1, x1A) Then
+            If IsLessEqual3(y1, y1A) AndAlso IsGreaterEqual3(y1, y1B) OrElse
+                 IsLessEqual3(y1, y1B) AndAlso IsGreaterEqual3(y1, y1A) Then
 
                 'Comprobamos que el punto calculado esta dentro del arco
                 angulo = Math.Acos((x1 - xc) / arc.Radio)
@@ -111,10 +111,10 @@ Partial Module mObtenerPuntosInterseccion
             End If
         End If
         ' The second root is checked and appended independently of the first.
-        If IsLessEqual3(x2, AxisA0) AndAlso IsGreaterEqual3(x2, Ax) OrElse
-          IsLessEqual3(x2, Ax) AndAlso IsGreaterEqual3(x2, AxisA0) Then
-            If IsLessEqual3(y2, AxisB0) AndAlso IsGreaterEqual3(y2, Ay) OrElse
-                 IsLessEqual3(y2, Ay) AndAlso IsGreaterEqual3(y2, AxisB0) Then
+        If IsLessEqual3(x2, x1A) AndAlso IsGreaterEqual3(x2, x1B) OrElse
+          IsLessEqual3(x2, x1B) AndAlso IsGreaterEqual3(x2, x1A) Then
+            If IsLessEqual3(y2, y1A) AndAlso IsGreaterEqual3(y2, y1B) OrElse
+                 IsLessEqual3(y2, y1B) AndAlso IsGreaterEqual3(y2, y1A) Then
 
                 'Comprobamos que el punto calculado esta dentro del arco
                 angulo = Math.Acos((x2 - xc) / arc.Radio)

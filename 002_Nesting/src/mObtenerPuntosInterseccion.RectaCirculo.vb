@@ -8,15 +8,15 @@ Partial Module mObtenerPuntosInterseccion
         Dim b As Double
         Dim d, e, f As Double
 
-        Dim AxisX0, AxisY0, Ax, Ay As Double
+        Dim x1A, y1A, x1B, y1B As Double
 
-        AxisX0 = rec.A.X
-        AxisY0 = rec.A.Y
-        Ax = rec.B.X
-        Ay = rec.B.Y
+        x1A = rec.A.X
+        y1A = rec.A.Y
+        x1B = rec.B.X
+        y1B = rec.B.Y
 
-        a = (Ay - AxisY0) / (Ax - AxisX0)
-        b = AxisY0 - a * AxisX0
+        a = (y1B - y1A) / (x1B - x1A)
+        b = y1A - a * x1A
 
         'circulo
         Dim xc As Double
@@ -33,8 +33,8 @@ Partial Module mObtenerPuntosInterseccion
 
         If Double.IsInfinity(a) Then
             'recta paralela al eje y
-            x1 = AxisX0
-            x2 = AxisX0
+            x1 = x1A
+            x2 = x1A
             'segun formula del circulo
             dis = r ^ 2 - ((x1 - xc) ^ 2)
             ' As in the sloped case below, tangency (dis near zero) reports no crossing.
@@ -72,12 +72,12 @@ Partial Module mObtenerPuntosInterseccion
         End If
 
         'sabemos que los puntos de corte estan en el rango del segmento
-        If IsLessEqual3(x1, AxisX0) AndAlso IsGreaterEqual3(x1, Ax) OrElse
-            IsLessEqual3(x1, Ax) AndAlso IsGreaterEqual3(x1, AxisX0) Then
+        If IsLessEqual3(x1, x1A) AndAlso IsGreaterEqual3(x1, x1B) OrElse
+            IsLessEqual3(x1, x1B) AndAlso IsGreaterEqual3(x1, x1A) Then
             ' A root is kept only if it is within the segment's X and Y range. Each root is
             ' checked on its own.
-            If IsLessEqual3(y1, AxisY0) AndAlso IsGreaterEqual3(y1, Ay) OrElse
-                 IsLessEqual3(y1, Ay) AndAlso IsGreaterEqual3(y1, AxisY0) Then
+            If IsLessEqual3(y1, y1A) AndAlso IsGreaterEqual3(y1, y1B) OrElse
+                 IsLessEqual3(y1, y1B) AndAlso IsGreaterEqual3(y1, y1A) Then
                 ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                 ptos(ptos.GetUpperBound(0)) = New Punto
                 ptos(ptos.GetUpperBound(0)).X = x1
@@ -85,10 +85,10 @@ Partial Module mObtenerPuntosInterseccion
                 solutions = True
             End If
         End If
-        If IsLessEqual3(x2, AxisX0) AndAlso IsGreaterEqual3(x2, Ax) OrElse
-          IsLessEqual3(x2, Ax) AndAlso IsGreaterEqual3(x2, AxisX0) Then
-            If IsLessEqual3(y2, AxisY0) AndAlso IsGreaterEqual3(y2, Ay) OrElse
-                 IsLessEqual3(y2, Ay) AndAlso IsGreaterEqual3(y2, AxisY0) Then
+        If IsLessEqual3(x2, x1A) AndAlso IsGreaterEqual3(x2, x1B) OrElse
+          IsLessEqual3(x2, x1B) AndAlso IsGreaterEqual3(x2, x1A) Then
+            If IsLessEqual3(y2, y1A) AndAlso IsGreaterEqual3(y2, y1B) OrElse
+                 IsLessEqual3(y2, y1B) AndAlso IsGreaterEqual3(y2, y1A) Then
                 ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                 ptos(ptos.GetUpperBound(0)) = New Punto
                 ptos(ptos.GetUpperBound(0)).X = x2
