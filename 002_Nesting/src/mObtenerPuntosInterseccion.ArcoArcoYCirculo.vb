@@ -8,18 +8,18 @@ Partial Module mObtenerPuntosInterseccion
     Public Function ObtenerPuntosInterseccion(ByRef arc1 As Arco, ByRef arc2 As Arco, ByRef ptos() As Punto) As Boolean
         '-------pregunto mirando los centros que radios
 
-        Dim xc1 As Double = DirectCast(arc1.Centro, Punto).X
-        Dim yc1 As Double = DirectCast(arc1.Centro, Punto).Y
-        Dim xc2 As Double = DirectCast(arc2.Centro, Punto).X
-        Dim yc2 As Double = DirectCast(arc2.Centro, Punto).Y
+        Dim xc1 As Double = arc1.Centro.X
+        Dim yc1 As Double = arc1.Centro.Y
+        Dim xc2 As Double = arc2.Centro.X
+        Dim yc2 As Double = arc2.Centro.Y
 
         Dim dis2 As Double
         Dim m, n1, n2 As Double
         Dim a, b, c As Double
-        Dim x_noncircular As Double
-        Dim x_trans As Double
-        Dim match_h_x_trans As Boolean
-        Dim match_v_x_trans As Boolean
+        Dim n3 As Double
+        Dim n As Double
+        Dim Cumple1 As Boolean
+        Dim Cumple2 As Boolean
         Dim h_x, v_x As Double
         Dim h_y, v_y As Double
         Dim r1, r2, dd As Double
@@ -70,18 +70,17 @@ Partial Module mObtenerPuntosInterseccion
             v_x = xc2 + Math.Cos(AngAux1) * arc2.Radio
             v_y = yc2 - Math.Sin(AngAux1) * arc2.Radio
         Else
-            ' Subtracting the two circle equations gives the line through both crossings, y = m*x
-            ' + x_trans.
+            ' Subtracting the two circle equations gives the line through both crossings, y = m*x + n.
             m = (xc1 - xc2) / (yc2 - yc1)
             n1 = (arc1.Radio ^ 2) - (arc2.Radio ^ 2)
             n2 = (yc2 ^ 2) - (yc1 ^ 2)
-            x_noncircular = (xc2 ^ 2) - (xc1 ^ 2)
+            n3 = (xc2 ^ 2) - (xc1 ^ 2)
 
-            x_trans = (n1 + n2 + x_noncircular) / ((2 * yc2) - (2 * yc1))
+            n = (n1 + n2 + n3) / ((2 * yc2) - (2 * yc1))
             ' Putting that line into arc1's circle gives a*x^2 + b*x + c = 0.
             a = (m ^ 2) + 1
-            b = (2 * m * x_trans) - (2 * xc1) - (2 * yc1 * m)
-            c = (-x_trans * 2 * yc1) + (x_trans ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (arc1.Radio ^ 2)
+            b = (2 * m * n) - (2 * xc1) - (2 * yc1 * m)
+            c = (-n * 2 * yc1) + (n ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (arc1.Radio ^ 2)
 
             ' A discriminant at or below zero within mTolerance means the circles are tangent or
             ' do not cross, and the function returns False.
@@ -96,8 +95,8 @@ Partial Module mObtenerPuntosInterseccion
             h_x = (-b + dd) / (2 * a)
             v_x = (-b - dd) / (2 * a)
 
-            h_y = (m * h_x) + x_trans
-            v_y = (m * v_x) + x_trans
+            h_y = (m * h_x) + n
+            v_y = (m * v_x) + n
         End If
 
         AngAux1 = Math.Acos((h_x - xc1) / arc1.Radio)
@@ -106,26 +105,26 @@ Partial Module mObtenerPuntosInterseccion
         If arc1.AnguloInicio < arc1.AnguloFin Then
             If IsLessEqual(AngAux1, arc1.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
-                match_h_x_trans = True
+                Cumple1 = True
             End If
         ElseIf Not (IsLess(AngAux1, arc1.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc1.AnguloFin, ToleranceSmall)) Then
-            match_h_x_trans = True
+            Cumple1 = True
         End If
-        ' Here match_v_x_trans records whether h lies on arc2.
+        ' Here Cumple2 records whether h lies on arc2.
         AngAux1 = Math.Acos((h_x - xc2) / arc2.Radio)
         AngAux1 = Cuadrantes(AngAux1, h_x - xc2, h_y - yc2)
 
         If arc2.AnguloInicio < arc2.AnguloFin Then
             If IsLessEqual(AngAux1, arc2.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc2.AnguloInicio, ToleranceSmall) Then
-                match_v_x_trans = True
+                Cumple2 = True
             End If
         ElseIf Not (IsLess(AngAux1, arc2.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc2.AnguloFin, ToleranceSmall)) Then
-            match_v_x_trans = True
+            Cumple2 = True
         End If
         ' A point is appended only if it lies on both arcs.
-        If match_h_x_trans Then
-            If match_v_x_trans Then
+        If Cumple1 Then
+            If Cumple2 Then
                 ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                 ptos(ptos.GetUpperBound(0)) = New Punto
                 ptos(ptos.GetUpperBound(0)).X = h_x
@@ -136,10 +135,10 @@ Partial Module mObtenerPuntosInterseccion
 
         'Para el Angulo menor
 
-        match_h_x_trans = False
+        Cumple1 = False
 
         ' Both flags must be cleared before v is tested, or a match for h would carry over.
-        match_v_x_trans = False
+        Cumple2 = False
 
 
         AngAux1 = Math.Acos((v_x - xc1) / arc1.Radio)
@@ -149,10 +148,10 @@ Partial Module mObtenerPuntosInterseccion
         If arc1.AnguloInicio < arc1.AnguloFin Then
             If IsLessEqual(AngAux1, arc1.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc1.AnguloInicio, ToleranceSmall) Then
-                match_h_x_trans = True
+                Cumple1 = True
             End If
         ElseIf Not (IsLess(AngAux1, arc1.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc1.AnguloFin, ToleranceSmall)) Then
-            match_h_x_trans = True
+            Cumple1 = True
         End If
         AngAux1 = Math.Acos((v_x - xc2) / arc2.Radio)
         AngAux1 = Cuadrantes(AngAux1, v_x - xc2, v_y - yc2)
@@ -160,13 +159,13 @@ Partial Module mObtenerPuntosInterseccion
         If arc2.AnguloInicio < arc2.AnguloFin Then
             If IsLessEqual(AngAux1, arc2.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc2.AnguloInicio, ToleranceSmall) Then
-                match_v_x_trans = True
+                Cumple2 = True
             End If
         ElseIf Not (IsLess(AngAux1, arc2.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc2.AnguloFin, ToleranceSmall)) Then
-            match_v_x_trans = True
+            Cumple2 = True
         End If
-        If match_h_x_trans Then
-            If match_v_x_trans Then
+        If Cumple1 Then
+            If Cumple2 Then
                 ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
                 ptos(ptos.GetUpperBound(0)) = New Punto
                 ptos(ptos.GetUpperBound(0)).X = v_x
@@ -175,8 +174,8 @@ Partial Module mObtenerPuntosInterseccion
             End If
         End If
 
-        match_h_x_trans = False
-        match_v_x_trans = False
+        Cumple1 = False
+        Cumple2 = False
 
         Return solutions
     End Function
@@ -189,17 +188,17 @@ Partial Module mObtenerPuntosInterseccion
                                               ByRef ptos() As Punto) As Boolean
         '-------pregunto mirando los centros que radios
 
-        Dim xc1 As Double = DirectCast(cir.Centro, Punto).X
-        Dim yc1 As Double = DirectCast(cir.Centro, Punto).Y
-        Dim xc2 As Double = DirectCast(arc.Centro, Punto).X
-        Dim yc2 As Double = DirectCast(arc.Centro, Punto).Y
+        Dim xc1 As Double = cir.Centro.X
+        Dim yc1 As Double = cir.Centro.Y
+        Dim xc2 As Double = arc.Centro.X
+        Dim yc2 As Double = arc.Centro.Y
 
         Dim dis2 As Double
         Dim m, n1, n2 As Double
         Dim a, b, c As Double
-        Dim x_noncircular As Double
-        Dim x_trans As Double
-        Dim match_h_x_trans As Boolean
+        Dim n3 As Double
+        Dim n As Double
+        Dim Cumple1 As Boolean
         Dim h_x, v_x As Double
         Dim h_y, v_y As Double
         Dim r1, r2, dd As Double
@@ -244,12 +243,12 @@ Partial Module mObtenerPuntosInterseccion
             m = (xc2 - xc1) / (yc1 - yc2)
             n1 = (arc.Radio ^ 2) - (cir.Radio ^ 2)
             n2 = (yc1 ^ 2) - (yc2 ^ 2)
-            x_noncircular = (xc1 ^ 2) - (xc2 ^ 2)
+            n3 = (xc1 ^ 2) - (xc2 ^ 2)
 
-            x_trans = (n1 + n2 + x_noncircular) / ((2 * yc1) - (2 * yc2))
+            n = (n1 + n2 + n3) / ((2 * yc1) - (2 * yc2))
             a = (m ^ 2) + 1
-            b = (2 * m * x_trans) - (2 * xc2) - (2 * yc2 * m)
-            c = (-x_trans * 2 * yc2) + (x_trans ^ 2) + (xc2 ^ 2) + (yc2 ^ 2) - (arc.Radio ^ 2)
+            b = (2 * m * n) - (2 * xc2) - (2 * yc2 * m)
+            c = (-n * 2 * yc2) + (n ^ 2) + (xc2 ^ 2) + (yc2 ^ 2) - (arc.Radio ^ 2)
 
             ' A discriminant at or below zero within mTolerance means tangency or no crossing.
             If IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
@@ -261,8 +260,8 @@ Partial Module mObtenerPuntosInterseccion
             h_x = (-b + dd) / (2 * a)
             v_x = (-b - dd) / (2 * a)
 
-            h_y = (m * h_x) + x_trans
-            v_y = (m * v_x) + x_trans
+            h_y = (m * h_x) + n
+            v_y = (m * v_x) + n
         End If
 
         ' The angle is measured from the arc's centre, since only the arc limits where points may
@@ -273,10 +272,10 @@ Partial Module mObtenerPuntosInterseccion
         If arc.AnguloInicio < arc.AnguloFin Then
             If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
-                match_h_x_trans = True
+                Cumple1 = True
             End If
         ElseIf Not (IsLess(AngAux1, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc.AnguloFin, ToleranceSmall)) Then
-            match_h_x_trans = True
+            Cumple1 = True
         End If
 
         AngAux1 = Math.Acos((h_x - xc1) / cir.Radio)
@@ -284,7 +283,7 @@ Partial Module mObtenerPuntosInterseccion
 
 
         ' h is appended only when it lies within the arc's range.
-        If match_h_x_trans Then
+        If Cumple1 Then
             ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
             ptos(ptos.GetUpperBound(0)) = New Punto
             ptos(ptos.GetUpperBound(0)).X = h_x
@@ -294,7 +293,7 @@ Partial Module mObtenerPuntosInterseccion
 
         'Para el Angulo menor
 
-        match_h_x_trans = False
+        Cumple1 = False
 
 
         ' v gets the same test; the flag was reset so the result for h does not carry over.
@@ -304,14 +303,14 @@ Partial Module mObtenerPuntosInterseccion
         If arc.AnguloInicio < arc.AnguloFin Then
             If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
-                match_h_x_trans = True
+                Cumple1 = True
             End If
         ElseIf Not (IsLess(AngAux1, arc.AnguloInicio, ToleranceSmall) AndAlso IsGreater(AngAux1, arc.AnguloFin, ToleranceSmall)) Then
-            match_h_x_trans = True
+            Cumple1 = True
         End If
 
 
-        If match_h_x_trans Then
+        If Cumple1 Then
             ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
             ptos(ptos.GetUpperBound(0)) = New Punto
             ptos(ptos.GetUpperBound(0)).X = v_x
@@ -319,7 +318,7 @@ Partial Module mObtenerPuntosInterseccion
             solutions = True
         End If
 
-        match_h_x_trans = False
+        Cumple1 = False
 
         Return solutions
     End Function

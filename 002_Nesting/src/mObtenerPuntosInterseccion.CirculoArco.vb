@@ -8,19 +8,19 @@ Partial Module mObtenerPuntosInterseccion
                                                ByRef ptos() As Punto) As Boolean
         '-------pregunto mirando los centros que radios
 
-        Dim xc1 As Double = DirectCast(cir.Centro, Punto).X
-        Dim yc1 As Double = DirectCast(cir.Centro, Punto).Y
+        Dim xc1 As Double = cir.Centro.X
+        Dim yc1 As Double = cir.Centro.Y
         Dim xc2 As Double
         Dim yc2 As Double
-        xc2 = DirectCast(arc.Centro, Punto).X
-        yc2 = DirectCast(arc.Centro, Punto).Y
+        xc2 = arc.Centro.X
+        yc2 = arc.Centro.Y
 
         Dim dis2 As Double
         Dim m, n1, n2 As Double
         Dim a, b, c As Double
-        Dim x_noncircular As Double
-        Dim x_trans As Double
-        Dim match_h_x_trans As Boolean
+        Dim n3 As Double
+        Dim n As Double
+        Dim Cumple1 As Boolean
         Dim h_x, v_x As Double
         Dim h_y, v_y As Double
         Dim r1, r2, dd As Double
@@ -65,17 +65,17 @@ Partial Module mObtenerPuntosInterseccion
 
 
         Else
-            ' The line through both crossings is y = m*x + x_trans. Putting it into the circle's
+            ' The line through both crossings is y = m*x + n. Putting it into the circle's
             ' equation gives a*x^2 + b*x + c = 0.
             m = (xc1 - xc2) / (yc2 - yc1)
             n1 = (cir.Radio ^ 2) - (arc.Radio ^ 2)
             n2 = (yc2 ^ 2) - (yc1 ^ 2)
-            x_noncircular = (xc2 ^ 2) - (xc1 ^ 2)
+            n3 = (xc2 ^ 2) - (xc1 ^ 2)
 
-            x_trans = (n1 + n2 + x_noncircular) / ((2 * yc2) - (2 * yc1))
+            n = (n1 + n2 + n3) / ((2 * yc2) - (2 * yc1))
             a = (m ^ 2) + 1
-            b = (2 * m * x_trans) - (2 * xc1) - (2 * yc1 * m)
-            c = (-x_trans * 2 * yc1) + (x_trans ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (cir.Radio ^ 2)
+            b = (2 * m * n) - (2 * xc1) - (2 * yc1 * m)
+            c = (-n * 2 * yc1) + (n ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (cir.Radio ^ 2)
 
             ' Tangency or no crossing returns False before any point is appended.
             If IsLessEqual((b ^ 2) - (4 * a * c), 0, mTolerance) Then
@@ -87,8 +87,8 @@ Partial Module mObtenerPuntosInterseccion
             h_x = (-b + dd) / (2 * a)
             v_x = (-b - dd) / (2 * a)
 
-            h_y = (m * h_x) + x_trans
-            v_y = (m * v_x) + x_trans
+            h_y = (m * h_x) + n
+            v_y = (m * v_x) + n
         End If
 
 
@@ -102,15 +102,15 @@ Partial Module mObtenerPuntosInterseccion
         If arc.AnguloInicio < arc.AnguloFin Then
             If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
-                match_h_x_trans = True
+                Cumple1 = True
             End If
         ElseIf Not (Math.Round(AngAux1, 8) < Math.Round(arc.AnguloInicio, 8) AndAlso
                     (Math.Round(AngAux1, 8) > Math.Round(arc.AnguloFin, 8))) Then
-            match_h_x_trans = True
+            Cumple1 = True
         End If
 
         ' h is appended only when it lies on the arc.
-        If match_h_x_trans Then
+        If Cumple1 Then
             ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
             ptos(ptos.GetUpperBound(0)) = New Punto
             ptos(ptos.GetUpperBound(0)).X = h_x
@@ -119,7 +119,7 @@ Partial Module mObtenerPuntosInterseccion
         End If
 
         'Para el Angulo menor
-        match_h_x_trans = False
+        Cumple1 = False
 
         ' The flag was reset above so the result for h does not carry over to v.
         AngAux1 = Math.Acos((v_x - xc2) / arc.Radio)
@@ -128,14 +128,14 @@ Partial Module mObtenerPuntosInterseccion
         If arc.AnguloInicio < arc.AnguloFin Then
             If IsLessEqual(AngAux1, arc.AnguloFin, ToleranceSmall) AndAlso
                     IsGreaterEqual(AngAux1, arc.AnguloInicio, ToleranceSmall) Then
-                match_h_x_trans = True
+                Cumple1 = True
             End If
         ElseIf Not (Math.Round(AngAux1, 8) < Math.Round(arc.AnguloInicio, 8) AndAlso
                     (Math.Round(AngAux1, 8) > Math.Round(arc.AnguloFin, 8))) Then
-            match_h_x_trans = True
+            Cumple1 = True
         End If
 
-        If match_h_x_trans Then
+        If Cumple1 Then
             ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
             ptos(ptos.GetUpperBound(0)) = New Punto
             ptos(ptos.GetUpperBound(0)).X = v_x
@@ -143,7 +143,7 @@ Partial Module mObtenerPuntosInterseccion
             solutions = True
         End If
 
-        match_h_x_trans = False
+        Cumple1 = False
 
         Return solutions
     End Function

@@ -25,8 +25,8 @@ Partial Module mObtenerPuntosInterseccion
 
         Dim m, n1, n2 As Double
         Dim a, b, c As Double
-        Dim x_noncircular As Double
-        Dim x_trans As Double
+        Dim n3 As Double
+        Dim n As Double
         Dim h_x, v_x As Double
         Dim h_y, v_y As Double
         Dim r1, r2, dd As Double
@@ -60,16 +60,16 @@ Partial Module mObtenerPuntosInterseccion
             v_y = yc2 - Math.Sin(AngAux1) * cir2.Radio
         Else
 
-            'calculo de m yx_trans formulas vistas en presentacion del curso
+            'calculo de m y n formulas vistas en presentacion del curso
             m = (xc1 - xc2) / (yc2 - yc1)
             n1 = (cir1.Radio ^ 2) - (cir2.Radio ^ 2)
             n2 = (yc2 ^ 2) - (yc1 ^ 2)
-            x_noncircular = (xc2 ^ 2) - (xc1 ^ 2)
-            x_trans = (n1 + n2 + x_noncircular) / ((2 * yc2) - (2 * yc1))
+            n3 = (xc2 ^ 2) - (xc1 ^ 2)
+            n = (n1 + n2 + n3) / ((2 * yc2) - (2 * yc1))
             'se calcula tambien a b c que son las constates de la ecuacion de segundo grado a*r^2+b*r+c
             a = (m ^ 2) + 1
-            b = (2 * m * x_trans) - (2 * xc1) - (2 * yc1 * m)
-            c = (-x_trans * 2 * yc1) + (x_trans ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (cir1.Radio ^ 2)
+            b = (2 * m * n) - (2 * xc1) - (2 * yc1 * m)
+            c = (-n * 2 * yc1) + (n ^ 2) + (xc1 ^ 2) + (yc1 ^ 2) - (cir1.Radio ^ 2)
 
             ' A discriminant at or below zero within mTolerance means tangency or no crossing, so
             ' nothing is appended.
@@ -82,8 +82,8 @@ Partial Module mObtenerPuntosInterseccion
             h_x = (-b + dd) / (2 * a)
             v_x = (-b - dd) / (2 * a)
             'Se calcula la ordenada
-            h_y = (m * h_x) + x_trans
-            v_y = (m * v_x) + x_trans
+            h_y = (m * h_x) + n
+            v_y = (m * v_x) + n
         End If
         ReDim Preserve ptos(ptos.GetUpperBound(0) + 1)
         ptos(ptos.GetUpperBound(0)) = New Punto
