@@ -14,15 +14,9 @@ Public Partial Module mObtenerPuntosInterseccion
         ' finds no point.
         Dim PuntosAux(-1) As Punto
         Dim inter As Boolean = False
-        Dim inter2 As Boolean
         Dim tam As Integer
 
-        If inter = False Then
-            inter2 = ObtenerPuntosInterseccion(fig1.Exterior, fig2, PuntosAux)
-        Else
-            inter2 = True
-        End If
-        inter = inter2
+        inter = ObtenerPuntosInterseccion(fig1.Exterior, fig2, PuntosAux)
 
         ' Append step. If ptos holds 3 points (tam = 2) and PuntosAux holds 2, ptos grows to upper
         ' bound 4 and the new points are copied from index 3.
@@ -49,15 +43,9 @@ Public Partial Module mObtenerPuntosInterseccion
     Public Function ObtenerPuntosInterseccion(ByRef pol1 As Polilinea, ByRef fig As Figura, ByRef ptos() As Punto) As Boolean
         Dim PuntosAux(-1) As Punto
         Dim inter As Boolean = False
-        Dim inter2 As Boolean
         Dim tam As Integer
 
-        If inter = False Then
-            inter2 = ObtenerPuntosInterseccion(pol1, fig.Exterior, PuntosAux)
-        Else
-            inter2 = True
-        End If
-        inter = inter2
+        inter = ObtenerPuntosInterseccion(pol1, fig.Exterior, PuntosAux)
 
         tam = ptos.GetUpperBound(0)
         ReDim Preserve ptos(tam + PuntosAux.Length)
