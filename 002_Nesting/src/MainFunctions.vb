@@ -46,7 +46,6 @@ Public Module MainFunctions
     ''' </summary>
     Public Sub InicializarShapes()
 
-        Dim f As New Figura
         Dim i As Integer
         Dim j As Integer
         Dim numShapes As Integer
@@ -1548,21 +1547,16 @@ Public Module MainFunctions
 
         Dim Recto As Linea
         Dim numSolape As List(Of Punto)
-        Dim common As Punto.Point2DEqlComparer = Punto.eqlComparer(mTolerance)
-        Dim pAux() As Punto
         Dim p As Polilinea
         Dim desp_vert As Double
 
         Dim CoordenadaX As Double
-        pAux = New Punto() {}
 
         If Not TiposVblesCtes.currentBW.CancellationPending Then
 
             If (f1 IsNot Nothing) And (f2 IsNot Nothing) Then
 
                 If (EstaDentro(f1, f2, bMultiTorch)) Then
-
-                    p = f1.Exterior
 
                     p = f2.Exterior
 
@@ -1695,7 +1689,7 @@ Public Module MainFunctions
         'Si la polilinea esta cerrada los puntos de corte se comparan con una tolerancia de 0.001
         If IsEqual(lineas(0).A.X, lineas(lineas.GetUpperBound(0)).B.X) And IsEqual(lineas(0).A.Y, lineas(lineas.GetUpperBound(0)).B.Y) Then
             ' On a closed outline, crossings closer than 0.001 count as one.
-            eql = Punto.eqlComparer(0.001)
+            eql = Punto.eqlComparer(mTolerance3)
         Else
             eql = Punto.eqlComparer(mTolerance2)
         End If
@@ -1951,7 +1945,7 @@ Public Module MainFunctions
                     opt = Aleatorio(order.GetUpperBound(0))
                 End If
 
-                Dim kans(opt - 1) As Integer
+                Dim ciclo(opt - 1) As Integer
                 Dim pos As Integer
 
                 Dim aux3(opt - 1) As Integer
@@ -1960,13 +1954,13 @@ Public Module MainFunctions
                     aux3(j) = j
                 Next
 
-                ' kans becomes a random permutation of 0 to opt - 1, drawn from aux3 and closing
+                ' ciclo becomes a random permutation of 0 to opt - 1, drawn from aux3 and closing
                 ' the gap after each draw.
                 For j As Integer = 0 To opt - 1
 
                     pos = Aleatorio(aux3.GetUpperBound(0))
 
-                    kans(j) = aux3(pos - 1)
+                    ciclo(j) = aux3(pos - 1)
 
                     ' Corremos el array aux3
                     For k As Integer = pos - 1 To aux3.GetUpperBound(0) - 1 Step 1
@@ -1982,13 +1976,13 @@ Public Module MainFunctions
                     CopiarFiguraSheet(order, VecGen, x, x)
                 Next
 
-                ' Cycle: column kans(0) goes to kans(1), and so on, and kans(opt - 1) goes back to
-                ' kans(0). order needs at least opt columns.
+                ' Cycle: column ciclo(0) goes to ciclo(1), and so on, and ciclo(opt - 1) goes back to
+                ' ciclo(0). order needs at least opt columns.
                 For x As Integer = 0 To opt - 2 Step 1
-                    CopiarFiguraSheet(order, VecGen, kans(x), kans(x + 1))
+                    CopiarFiguraSheet(order, VecGen, ciclo(x), ciclo(x + 1))
                 Next
 
-                CopiarFiguraSheet(order, VecGen, kans(opt - 1), kans(0))
+                CopiarFiguraSheet(order, VecGen, ciclo(opt - 1), ciclo(0))
 
         End Select
 
