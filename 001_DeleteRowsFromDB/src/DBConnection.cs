@@ -1,5 +1,4 @@
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Data;
 using System.Data.Common;
@@ -12,8 +11,7 @@ namespace DeleteRowsFromDB
     /// Shared connection, adapter and table state; each query call replaces the adapter and table,
     /// so a returned table stays valid only until the next query call.
     /// </summary>
-    [StandardModule]
-    internal sealed class DBConnection
+    internal static class DBConnection
     {
         private static OleDbConnection con;
         private static OleDbDataAdapter da = new OleDbDataAdapter();
@@ -30,29 +28,23 @@ namespace DeleteRowsFromDB
             {
                 DBConnection.con = new OleDbConnection(connectionString);
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                ProjectData.ClearProjectError();
             }
         }
 
         public static DataTable ConectarTablaTextBox()
         {
-            string evidence = "SELECT * FROM MachineFeatures";
-            DBConnection.da = new OleDbDataAdapter(evidence, DBConnection.con);
+            string commandString = "SELECT * FROM MachineFeatures";
+            DBConnection.da = new OleDbDataAdapter(commandString, DBConnection.con);
             try
             {
                 DBConnection.dt = new DataTable();
                 DBConnection.da.Fill(DBConnection.dt);
                 return DBConnection.dt;
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                ProjectData.ClearProjectError();
             }
             return null;
         }
@@ -63,11 +55,11 @@ namespace DeleteRowsFromDB
             object[] parameters = new object[0];
             // All three "-1" means nothing is chosen yet, so the query lists the distinct
             // manufacturers.
-            if (Operators.CompareString(MachineManufacturer, "-1", false) == 0 & (Operators.CompareString(PlasmaGenerator, "-1", false) == 0 & Operators.CompareString(MaterialIndex, "-1", false) == 0))
+            if (MachineManufacturer == "-1" && PlasmaGenerator == "-1" && MaterialIndex == "-1")
             {
                 commandString = "SELECT DISTINCT MachineManufacturer FROM TechnologyTable ORDER BY MachineManufacturer";
             }
-            else if (Operators.CompareString(MachineManufacturer, "-1", false) != 0 & (Operators.CompareString(PlasmaGenerator, "-1", false) == 0 & Operators.CompareString(MaterialIndex, "-1", false) == 0))
+            else if (MachineManufacturer != "-1" && PlasmaGenerator == "-1" && MaterialIndex == "-1")
             {
                 // Manufacturer chosen but generator and material still "-1": list the generators
                 // for that manufacturer.
@@ -98,31 +90,24 @@ namespace DeleteRowsFromDB
                 DBConnection.da.Fill(DBConnection.dt);
                 return DBConnection.dt;
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                ProjectData.ClearProjectError();
             }
             return null;
         }
 
         public static DataTable ConectarTablaDataGridViewCostos()
         {
-            string evidence = "";
-            evidence = "SELECT AlPrice,SteelPrice,StainlessPrice,AlDensity,SteelDensity,StainlessDensity,MachinePrice,EngineeringPrice,EngineeringTime,ProgrammingPrice,ProgrammingTime,SetUpPrice,SetUpTime,GasType1m3,GasType2m3,GasType3m3,GasType4m3,GasType5m3,GasType6m3,GasType7m3,GasType8m3,DefaultGasType,BendingPrice,BendingTime,GrindingPrice,GrindingTime,DrillingPrice,DrillingTime,TappingPrice,TappingTime,CostPerPierce,ElectricityPrice FROM Costs";
-            DBConnection.da = new OleDbDataAdapter(evidence, DBConnection.con);
+            string commandString = "SELECT AlPrice,SteelPrice,StainlessPrice,AlDensity,SteelDensity,StainlessDensity,MachinePrice,EngineeringPrice,EngineeringTime,ProgrammingPrice,ProgrammingTime,SetUpPrice,SetUpTime,GasType1m3,GasType2m3,GasType3m3,GasType4m3,GasType5m3,GasType6m3,GasType7m3,GasType8m3,DefaultGasType,BendingPrice,BendingTime,GrindingPrice,GrindingTime,DrillingPrice,DrillingTime,TappingPrice,TappingTime,CostPerPierce,ElectricityPrice FROM Costs";
+            DBConnection.da = new OleDbDataAdapter(commandString, DBConnection.con);
             try
             {
                 DBConnection.dt = new DataTable();
                 DBConnection.da.Fill(DBConnection.dt);
                 return DBConnection.dt;
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                ProjectData.ClearProjectError();
             }
             return null;
         }
@@ -137,11 +122,8 @@ namespace DeleteRowsFromDB
                 // The rows belong to the shared table, which the next query call replaces.
                 return DBConnection.dt.Rows;
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                ProjectData.ClearProjectError();
             }
             return null;
         }

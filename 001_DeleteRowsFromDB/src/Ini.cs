@@ -1,5 +1,4 @@
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
@@ -7,8 +6,7 @@ using System.Text;
 
 namespace DeleteRowsFromDB
 {
-	[StandardModule]
-	internal sealed class Ini
+	internal static class Ini
 	{
 		public static string INIpath;
 
@@ -46,8 +44,7 @@ namespace DeleteRowsFromDB
 
         public static void DeleteRows()
         {
-            string Mfr = "";
-            Mfr = LeerIni("MANUFACTURER", "Manufacturer");
+            string Mfr = LeerIni("MANUFACTURER", "Manufacturer");
             // With no manufacturer configured every row would go, so nothing is deleted.
             if (Mfr.Length == 0)
             {

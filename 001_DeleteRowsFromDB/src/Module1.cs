@@ -2,14 +2,12 @@ using System;
 using System.Data.Common;
 using System.Data.OleDb;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace DeleteRowsFromDB
 {
-	[StandardModule]
-	internal sealed class Module1
+	internal static class Module1
 	{
-        public static string sMain = Conversions.ToString(0);
+        public static string sMain = "0";
 
         [STAThread]
         public static void Main()
