@@ -239,7 +239,6 @@ Public Module mResolveIntersect
         Dim solape As Double
         Dim puntosint2() As Punto
 
-        ReDim puntosint2(-1)
         ' Second measure: the height of the arc above rA's line where the line returned by
         ' Perpendicular for rA and the arc's centre crosses the arc.
         perpe = Perpendicular(rA, cB.Centro)
@@ -352,7 +351,6 @@ Public Module mResolveIntersect
         Dim solape2 As Double
         Dim solape As Double
         Dim puntosint2() As Punto
-        ReDim puntosint2(-1)
         perpe = Perpendicular(rA, cB.Centro)
         ReDim puntosint2(-1)
         ObtenerPuntosInterseccion(perpe, cB, puntosint2)
@@ -484,10 +482,6 @@ Public Module mResolveIntersect
         Dim solape As Double
 
 
-        ReDim puntosint2(-1)
-        Array.Clear(puntosint2, puntosint2.GetLowerBound(0), puntosint2.Length)
-        ReDim puntosint2(-1)
-        Array.Clear(puntosint2, puntosint2.GetLowerBound(0), puntosint2.Length)
         ReDim puntosint2(-1)
         'perpendicular
 
@@ -814,10 +808,6 @@ Public Module mResolveIntersect
         Dim overlap4 As Double
         Dim solape As Double
         Dim puntosint2() As Punto
-        ReDim puntosint2(-1)
-        Array.Clear(puntosint2, puntosint2.GetLowerBound(0), puntosint2.Length)
-        ReDim puntosint2(-1)
-        Array.Clear(puntosint2, puntosint2.GetLowerBound(0), puntosint2.Length)
         ReDim puntosint2(-1)
 
         perpe = Perpendicular(rB, cA.Centro)
