@@ -42,7 +42,7 @@ Partial Module mObtenerPuntosInterseccion
             ' Both vertical: rec1's A end, or the nearest end of rec2 when A lies off rec2; the
             ' range tests below decide whether that point is on both.
             sc = X1A
-            tc = Math.Min(Math.Max(Y1A, Math.Min(Y2A, Y2B)), Math.Max(Y2A, Y2B))
+            tc = Math.Clamp(Y1A, Math.Min(Y2A, Y2B), Math.Max(Y2A, Y2B))
         ElseIf Double.IsInfinity(m1) Then 'recta 1 paralela al eje y
             sc = X1A
             tc = m2 * X1A + n2
@@ -56,7 +56,7 @@ Partial Module mObtenerPuntosInterseccion
             ' coincide return False.
             If IsEqual3(m1, m2) Then
                 If IsEqual3(n1, n2) Then 'las rectas coinciden
-                    sc = Math.Min(Math.Max(X1A, Math.Min(X2A, X2B)), Math.Max(X2A, X2B))
+                    sc = Math.Clamp(X1A, Math.Min(X2A, X2B), Math.Max(X2A, X2B))
                 Else
                     Return False
                 End If

@@ -125,7 +125,7 @@ Public Module mTieneInterseccion
             ' Both vertical: rec1's A end, or the nearest end of rec2 when A lies off rec2; the
             ' range tests below decide whether that point is on both.
             xInter = rec1.A.X
-            yInter = Math.Min(Math.Max(rec1.A.Y, Math.Min(yRecta1, yRecta2)), Math.Max(yRecta1, yRecta2))
+            yInter = Math.Clamp(rec1.A.Y, Math.Min(yRecta1, yRecta2), Math.Max(yRecta1, yRecta2))
         ElseIf Double.IsInfinity(RecA1) Then
             xInter = rec1.A.X
             yInter = RecA2 * (rec1.A.X - xRecta1) + yRecta1
@@ -142,7 +142,7 @@ Public Module mTieneInterseccion
                 '2
                 If IsEqual3(RecB1, RecB2) Then
                     '2a
-                    xInter = Math.Min(Math.Max(rec1.A.X, Math.Min(xRecta1, xRecta2)), Math.Max(xRecta1, xRecta2))
+                    xInter = Math.Clamp(rec1.A.X, Math.Min(xRecta1, xRecta2), Math.Max(xRecta1, xRecta2))
                     yInter = RecA1 * xInter + RecB1
                     ' continua
                 Else
